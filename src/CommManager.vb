@@ -28,6 +28,7 @@ Public Class CommManager
     Private MessageColor As Color() = New Color(4) {Color.Blue, Color.Green, Color.Black, Color.Orange, Color.Red}
 
     Private comPort As New SerialPort()
+    Private pollThread As Thread
     Private write As Boolean = True
     Private COMSemaphore As Semaphore
     Private Selection As MBusSelection
@@ -357,6 +358,13 @@ Public Class CommManager
             comPort.RtsEnable = Convert.ToBoolean(_RTS)
             comPort.PortName = _portName
             comPort.Open()
+            ' Mono's SerialPort never raises DataReceived; there one background thread polls the
+            ' port and calls the handler while bytes wait.
+            If IsNothing(pollThread) And Not IsNothing(System.Type.GetType("Mono.Runtime")) Then
+                pollThread = New Thread(AddressOf pollPort)
+                pollThread.IsBackground = True
+                pollThread.Start()
+            End If
             _type = MessageType.Normal
             _msg = comPort.PortName + " is open at " & DateTime.Now
             DisplayStatus(_type, _msg)
@@ -426,6 +434,15 @@ Public Class CommManager
                 DisplayData(_type, "Unknow Transmission Type !") ' write to the terminal window
         End Select
     End Sub
+    Private Sub pollPort()
+        Do
+            Try
+                If comPort.IsOpen AndAlso comPort.BytesToRead > 0 Then comPort_DataReceived(comPort, Nothing)
+            Catch ex As Exception
+            End Try
+            Thread.Sleep(10)
+        Loop
+    End Sub
     Private Sub comPort_Timeout()
         Try
             resetTelegram()
@@ -473,6 +490,7 @@ Public Class CommManager
                         Tel.Frame = MBusFrame.Long
                         Tel.Data = rxBuffer
                         Tel.Length = Tel.Data.Length
+                        GoTo Terminated
                     Case &HE5
                         Tel.Frame = MBusFrame.Single
                         Tel.Status = MBusStatus.Terminated
@@ -494,8 +512,9 @@ Public Class CommManager
                 ' tot keeps the old length as the write offset: with 3 bytes held and 4 arriving,
                 ' Data grows to 7 and the new bytes land at 3 to 6.
                 ReDim Preserve Tel.Data(Tel.Length - 1)
-' A short frame complete in its first chunk jumps here with tot = 0. Tel.Data is rxBuffer itself,
-' so the copy rewrites the same bytes and only the length test below matters.
+' A long frame's first chunk, or a short frame complete in its first chunk, jumps here with tot = 0.
+' Tel.Data is rxBuffer itself, so the copy rewrites the same bytes and only the length test below
+' matters.
 Terminated:
                 For x = 0 To (rxBuffer.Length - 1)
                     Tel.Data(tot + x) = rxBuffer(x)
@@ -785,7 +804,8 @@ EndReceive:
                 If (Tel.Address = &HFE) Then
                     rec = CType(_Counters.Item(1), MBusRecord)
                     Tel.Address = rec.Address
-                ElseIf Tel.Address = CInt(&HFD) Then
+                End If
+                If Tel.Address = CInt(&HFD) Then
                     For Each rec In _Counters
                         If (rec.Bytes.Length <> 0) Then
                             If (Selection.matches(rec) = True) Then
@@ -827,9 +847,8 @@ EndReceive:
                         If (rec.Bytes.Length <> 0) Then
                             If (rec.Address = Tel.Address) Then
                                 ' Same cycling as the secondary-address branch, keyed by the
-                                ' primary address. Reading _TelePnt here needs an entry for this
-                                ' address, which a 0x40 telegram creates; without one the lookup
-                                ' throws and ends in the log entry of the Catch below.
+                                ' primary address.
+                                If Not _TelePnt.ContainsKey(Tel.Address) Then _TelePnt.Add(Tel.Address, 1)
                                 If (rec.TeleMax > 1) Then
                                     If ((_TelePnt(Tel.Address) > rec.TeleMax) Or _TelePnt(Tel.Address) < 1) Then _TelePnt(Tel.Address) = 1
                                     If (rec.TeleNum >= _TelePnt(Tel.Address)) Then

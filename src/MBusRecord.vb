@@ -132,7 +132,7 @@ Public Class MBusRecord
             ' Position text is telegram number and value number. Example: telNum 3 and ValuNum 2
             ' give "3 - 2".
             m_Posi = CStr(telNum) & " - " & CStr(ValuNum)
-            m_Unit = mBusCTRL.Unit(ValuNum)
+            m_Unit = mBusCTRL.APPUnit(ValuNum)
             m_Tarif = mBusCTRL.APPTariffNo(ValuNum)
             m_Stor = mBusCTRL.APPStorageNo(ValuNum)
 
