@@ -413,65 +413,7 @@ Partial Public Class frmScanner
             Writer.WriteLine("")
 
 
-            Dim val As Integer
-            nbTel = 0
-
-            For Each rec As MBusRecord In Records
-                If rec.Bytes.Length <> 0 Then
-                    If rec.TeleNum = 1 Then
-                        nbTel = nbTel + 1
-                        Writer.WriteLine("[Scan_" & nbTel & "]")
-                        Writer.WriteLine("Address=" & rec.Address)
-                        Writer.WriteLine("ID=" & rec.ID.ToString("X"))
-                        Writer.WriteLine("ManufacturerHex=" & rec.ManuCode.ToString("X4") & "h")
-                        Writer.WriteLine("ManufacturerAsc=" & rec.Manuf)
-                        Writer.WriteLine("MediumHex=" & rec.MedCode.ToString("X2") & "h")
-                        Writer.WriteLine("MediumAsc=" & rec.Medium)
-                        Writer.WriteLine("Status=" & rec.Status)
-                        Writer.WriteLine("Generation=" & rec.Generation)
-                        Writer.WriteLine("Signature=" & rec.Signature)
-                        Writer.WriteLine("Transmission=" & rec.TransmitCnt)
-                        Writer.WriteLine("Telegrams=" & rec.TeleMax)
-                        Writer.WriteLine("Name=" & rec.DeviceName)
-                        'Compoctd comments on one line only !
-                        Writer.WriteLine("Comments=" & rec.Comments.Replace(Environment.NewLine, "~"))
-                        Writer.WriteLine("")
-                    End If
-
-                    Writer.WriteLine("[Scan_" & nbTel & "Tel_" & rec.TeleNum & "]")
-                    Writer.WriteLine("Bytes=" & rec.BytesSp)
-                    Writer.WriteLine("Values=" & rec.NbVal)
-                    Writer.WriteLine("")
-
-                    val = 1
-                Else
-                    val = val + 1
-                End If
-
-                Writer.WriteLine("V" & val & "_DataHex=" & rec.DataField)
-                Writer.WriteLine("V" & val & "_VIFHex=" & rec.VIFHex)
-                Writer.WriteLine("V" & val & "_DIFAsc=" & rec.DIF)
-                Writer.WriteLine("V" & val & "_VIFAsc=" & rec.VIF)
-                Writer.WriteLine("V" & val & "_Tariff=" & rec.Tarif)
-                Writer.WriteLine("V" & val & "_Unit=" & rec.Unit)
-                Writer.WriteLine("V" & val & "_Storage=" & rec.Storage)
-                Writer.WriteLine("V" & val & "_Function=" & rec.FunctNum)
-                Writer.WriteLine("V" & val & "_FunctionAsc=" & rec.FunctAsc)
-                Writer.WriteLine("V" & val & "_VIFBase=" & rec.VIFBase.ToString("X2") & "h")
-                Writer.WriteLine("V" & val & "_VIFBits=" & rec.VIFBits)
-                Writer.WriteLine("V" & val & "_VIFTable=" & rec.VIFTable.ToString("X2") & "h")
-                Writer.WriteLine("V" & val & "_Value=" & rec.Value)
-
-                If rec.Selection Then
-                    Writer.WriteLine("V" & val & "_Selection=1")
-                Else
-                    Writer.WriteLine("V" & val & "_Selection=0")
-                End If
-
-                Writer.WriteLine("V" & val & "_Name=" & rec.Name)
-                Writer.WriteLine("")
-
-            Next
+            nbTel = WriteRecords(Writer, Records)
 
 
             ' lets point to our ini file
@@ -486,6 +428,73 @@ Partial Public Class frmScanner
             WriteIniFile(sFileName, "Devices", "Scan", nbTel)
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' Writes the telegrams and values of a data file, a section per meter and per telegram; returns
+    ''' the number of meters.
+    ''' </summary>
+    Friend Shared Function WriteRecords(ByVal Writer As StreamWriter, ByVal Records As Collection) As Integer
+        Dim val As Integer
+        Dim nbTel As Integer = 0
+
+        For Each rec As MBusRecord In Records
+            If rec.Bytes.Length <> 0 Then
+                If rec.TeleNum = 1 Then
+                    nbTel = nbTel + 1
+                    Writer.WriteLine("[Scan_" & nbTel & "]")
+                    Writer.WriteLine("Address=" & rec.Address)
+                    Writer.WriteLine("ID=" & rec.ID.ToString("X"))
+                    Writer.WriteLine("ManufacturerHex=" & rec.ManuCode.ToString("X4") & "h")
+                    Writer.WriteLine("ManufacturerAsc=" & rec.Manuf)
+                    Writer.WriteLine("MediumHex=" & rec.MedCode.ToString("X2") & "h")
+                    Writer.WriteLine("MediumAsc=" & rec.Medium)
+                    Writer.WriteLine("Status=" & rec.Status)
+                    Writer.WriteLine("Generation=" & rec.Generation)
+                    Writer.WriteLine("Signature=" & rec.Signature)
+                    Writer.WriteLine("Transmission=" & rec.TransmitCnt)
+                    Writer.WriteLine("Telegrams=" & rec.TeleMax)
+                    Writer.WriteLine("Name=" & rec.DeviceName)
+                    'Compoctd comments on one line only !
+                    Writer.WriteLine("Comments=" & rec.Comments.Replace(Environment.NewLine, "~"))
+                    Writer.WriteLine("")
+                End If
+
+                Writer.WriteLine("[Scan_" & nbTel & "Tel_" & rec.TeleNum & "]")
+                Writer.WriteLine("Bytes=" & rec.BytesSp)
+                Writer.WriteLine("Values=" & rec.NbVal)
+                Writer.WriteLine("")
+
+                val = 1
+            Else
+                val = val + 1
+            End If
+
+            Writer.WriteLine("V" & val & "_DataHex=" & rec.DataField)
+            Writer.WriteLine("V" & val & "_VIFHex=" & rec.VIFHex)
+            Writer.WriteLine("V" & val & "_DIFAsc=" & rec.DIF)
+            Writer.WriteLine("V" & val & "_VIFAsc=" & rec.VIF)
+            Writer.WriteLine("V" & val & "_Tariff=" & rec.Tarif)
+            Writer.WriteLine("V" & val & "_Unit=" & rec.Unit)
+            Writer.WriteLine("V" & val & "_Storage=" & rec.Storage)
+            Writer.WriteLine("V" & val & "_Function=" & rec.FunctNum)
+            Writer.WriteLine("V" & val & "_FunctionAsc=" & rec.FunctAsc)
+            Writer.WriteLine("V" & val & "_VIFBase=" & rec.VIFBase.ToString("X2") & "h")
+            Writer.WriteLine("V" & val & "_VIFBits=" & rec.VIFBits)
+            Writer.WriteLine("V" & val & "_VIFTable=" & rec.VIFTable.ToString("X2") & "h")
+            Writer.WriteLine("V" & val & "_Value=" & rec.Value)
+
+            If rec.Selection Then
+                Writer.WriteLine("V" & val & "_Selection=1")
+            Else
+                Writer.WriteLine("V" & val & "_Selection=0")
+            End If
+
+            Writer.WriteLine("V" & val & "_Name=" & rec.Name)
+            Writer.WriteLine("")
+
+        Next
+        Return nbTel
     End Function
 
 End Class

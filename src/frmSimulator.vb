@@ -160,7 +160,6 @@ Public Class frmSimulator
     Private Function SaveDataFile(ByVal sFileName As String) As Boolean
         Dim Writer As New StreamWriter(sFileName, False, System.Text.Encoding.Default)
         Dim nbTel As Integer = 0
-        Dim iv As Integer
         Try
             SaveDir = Path.GetDirectoryName(sFileName)
             Writer.WriteLine(";;**********************************************************************")
@@ -188,52 +187,7 @@ Public Class frmSimulator
             Writer.WriteLine("Scan=0")
             Writer.WriteLine("")
 
-            For Each rec As MBusRecord In Records
-                If rec.Bytes.Length <> 0 Then
-                    If rec.TeleNum = 1 Then
-                        nbTel = nbTel + 1
-                        Writer.WriteLine("[Scan_" & nbTel & "]")
-                        Writer.WriteLine("Address=" & rec.Address)
-                        Writer.WriteLine("ID=" & rec.ID.ToString("X"))
-                        Writer.WriteLine("ManufacturerHex=" & rec.ManuCode.ToString("X4") & "h")
-                        Writer.WriteLine("ManufacturerAsc=" & rec.Manuf)
-                        Writer.WriteLine("MediumHex=" & rec.MedCode.ToString("X2") & "h")
-                        Writer.WriteLine("MediumAsc=" & rec.Medium)
-                        Writer.WriteLine("Status=" & rec.Status)
-                        Writer.WriteLine("Generation=" & rec.Generation)
-                        Writer.WriteLine("Signature=" & rec.Signature)
-                        Writer.WriteLine("Transmission=" & rec.TransmitCnt)
-                        Writer.WriteLine("Telegrams=" & rec.TeleMax)
-                        Writer.WriteLine("Name=" & rec.DeviceName)
-                        Writer.WriteLine("Comments=" & rec.Comments.Replace(Environment.NewLine, "~"))
-                        Writer.WriteLine("")
-                    End If
-                    Writer.WriteLine("[Scan_" & nbTel & "Tel_" & rec.TeleNum & "]")
-                    Writer.WriteLine("Bytes=" & rec.BytesSp)
-                    Writer.WriteLine("Values=" & rec.NbVal)
-                    Writer.WriteLine("")
-                    iv = 1
-                Else
-                    iv = iv + 1
-                End If
-                Writer.WriteLine("V" & iv & "_DataHex=" & rec.DataField)
-                Writer.WriteLine("V" & iv & "_VIFHex=" & rec.VIFHex)
-                Writer.WriteLine("V" & iv & "_DIFAsc=" & rec.DIF)
-                Writer.WriteLine("V" & iv & "_VIFAsc=" & rec.VIF)
-                Writer.WriteLine("V" & iv & "_Tariff=" & rec.Tarif)
-                Writer.WriteLine("V" & iv & "_Unit=" & rec.Unit)
-                Writer.WriteLine("V" & iv & "_Storage=" & rec.Storage)
-                Writer.WriteLine("V" & iv & "_Function=" & rec.FunctNum)
-                Writer.WriteLine("V" & iv & "_FunctionAsc=" & rec.FunctAsc)
-                Writer.WriteLine("V" & iv & "_VIFBase=" & rec.VIFBase.ToString("X2") & "h")
-                Writer.WriteLine("V" & iv & "_VIFBits=" & rec.VIFBits)
-                Writer.WriteLine("V" & iv & "_VIFTable=" & rec.VIFTable.ToString("X2") & "h")
-                Writer.WriteLine("V" & iv & "_Value=" & rec.Value)
-                Writer.WriteLine("V" & iv & "_Selection=" & If(rec.Selection, 1, 0))
-                Writer.WriteLine("V" & iv & "_Name=" & rec.Name)
-                Writer.WriteLine("")
-            Next
-
+            nbTel = frmScanner.WriteRecords(Writer, Records)
             AppMain.WriteLastOpenFile(sFileName, WindowType.Simulator)
             Return True
         Catch ex As Exception
