@@ -379,17 +379,8 @@ Public Class SAIA_PG5
 
             If PG5AddOn Then
                 If sIniFile.EndsWith("." & SettingExt, StringComparison.OrdinalIgnoreCase) Then
-                    If getChannelSymbol(sIniFile) Then
-                        If Gateway.channels.Count = 0 Then
-                            PCD.ErrMsg = "No M-Bus Channel in the current PG5 project !"
-                            Exit Function
-                        ElseIf Gateway.channels.Count = 1 Then
-                            Gateway.Channel = Gateway.channels.Item(1)
-                        Else
-                            channelWindow = New frmMBusChannel()
-                            channelWindow.SelectChannel()
-                        End If
-                    Else
+                    ' getChannelSymbol has chosen the channel, with the dialog when there are several.
+                    If Not getChannelSymbol(sIniFile) Then
                         PCD.ErrMsg = "Get symbol Error : " & PCD.ErrMsg
                         Exit Function
                     End If

@@ -11,13 +11,22 @@
 #include <string.h>
 #include <strings.h>
 
+/* The file's path with Windows' separator '\\' taken as '/'. */
+static const char *unix_path(const char *file, char *out, size_t n)
+{
+    size_t i;
+    for (i = 0; file[i] && i < n - 1; i++) out[i] = file[i] == '\\' ? '/' : file[i];
+    out[i] = 0;
+    return out;
+}
+
 /* The file as lines; each line a malloc'd string without its line end. */
 typedef struct { char **line; int count; } ini_t;
 
 static void ini_load(ini_t *ini, const char *file)
 {
     char buf[4096];
-    FILE *f = fopen(file, "r");
+    FILE *f = fopen(unix_path(file, buf, sizeof buf), "r");
     ini->line = NULL;
     ini->count = 0;
     if (!f) return;
@@ -31,7 +40,8 @@ static void ini_load(ini_t *ini, const char *file)
 
 static int ini_save(ini_t *ini, const char *file)
 {
-    FILE *f = fopen(file, "w");
+    char path[4096];
+    FILE *f = fopen(unix_path(file, path, sizeof path), "w");
     int i;
     if (!f) return 0;
     for (i = 0; i < ini->count; i++) fprintf(f, "%s\r\n", ini->line[i]);
