@@ -309,8 +309,9 @@ Public Class MBusRecord
     ''' <value>The ID.</value>
     Public ReadOnly Property ID() As Long
         Get
-            ' The stored value is Integer, widened to Long here.
-            Return m_ID
+            ' The stored value is Integer; its 32 bits are read unsigned, so an ID from 80000000 on
+            ' is not widened to a negative Long.
+            Return m_ID And &HFFFFFFFFL
         End Get
     End Property
 

@@ -164,7 +164,7 @@ Partial Public Class frmScanner
                                 For j = 1 To mBusCTRL.APPDataRecordNumber
                                     ' valueCount runs across all telegrams of the entry, while j
                                     ' restarts at 1 in each telegram.
-                                    Rec = New MBusRecord(devInd, valueCount, j, i, nbTelegrams, "", -1, mBusCTRL)
+                                    Rec = New MBusRecord(devInd, valueCount, j, i, nbTelegrams, EntryImp.Value(7).Replace("~", Environment.NewLine), -1, mBusCTRL)
                                     ' Records is keyed by DataKey. A duplicate key throws, and
                                     ' that aborts the rest of the import through the Catch.
                                     Records.Add(Rec, Rec.DataKey)

@@ -32,12 +32,12 @@ Partial Public Class frmScanner
                     mBusCTRL.APPDebugFileName = Scanner.DebugFile
                 End If
             End If
-            ' Mode 2 is the checked device list. Otherwise start >= end gives a single read (mode
-            ' 0) with the end box pulled to the start value, and start < end gives a range (mode
-            ' 1).
+            ' Mode 2 is the checked device list. Otherwise the test address or start >= end gives
+            ' a single read (mode 0) with the end box pulled to the start value, and start < end
+            ' gives a range (mode 1).
             If rbtAddrScanList.Checked Then
                 readMode = 2
-            ElseIf Not (nudReadStart.Value < nudReadEnd.Value) Then
+            ElseIf rbtAddrTestAddr.Checked OrElse Not (nudReadStart.Value < nudReadEnd.Value) Then
                 readMode = 0
                 nudReadEnd.Value = nudReadStart.Value
             Else

@@ -86,7 +86,7 @@ Partial Public Class frmScanner
             sw.WriteLine("ID;Address;Manufacturer;Medium;Tariff;Unit;Storage;Function;Value;Value Information;BIF")
 
             For Each xRec As MBusRecord In Records
-                sw.WriteLine(xRec.ID & ";" & xRec.Address & ";" & xRec.Manuf & ";" & xRec.Medium & ";" & xRec.Tarif & ";" & xRec.Unit & ";" & xRec.Storage & ";" & xRec.FunctTxt & ";" & xRec.Value & ";" & xRec.VIF & ";" & xRec.DataField)
+                sw.WriteLine(xRec.ID.ToString("X") & ";" & xRec.Address & ";" & xRec.Manuf & ";" & xRec.Medium & ";" & xRec.Tarif & ";" & xRec.Unit & ";" & xRec.Storage & ";" & xRec.FunctTxt & ";" & xRec.Value & ";" & xRec.VIF & ";" & xRec.DataField)
             Next
 
             Return True

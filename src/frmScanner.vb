@@ -560,7 +560,7 @@ Partial Public Class frmScanner
         'nudReadEnd
         '
         Me.nudReadEnd.Location = New System.Drawing.Point(175, 18)
-        Me.nudReadEnd.Maximum = New Decimal(New Integer() {250, 0, 0, 0})
+        Me.nudReadEnd.Maximum = New Decimal(New Integer() {254, 0, 0, 0})
         Me.nudReadEnd.Name = "nudReadEnd"
         Me.nudReadEnd.Size = New System.Drawing.Size(47, 20)
         Me.nudReadEnd.TabIndex = 3
