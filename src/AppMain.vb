@@ -160,7 +160,7 @@ Public Class AppMain
                     ' A data file given on the command line opens as a viewer. readDataFile checks
                     ' the file and raises ViewerNb itself.
                     ScannerNb = 0
-                    ViewerNb = 1
+                    ViewerNb = 0
                     SimulatorNb = 0
                     Call readDataFile(DataFile, WindowType.Viewer)
                 Else

@@ -139,9 +139,9 @@ Public Class MBusSelection
     Private Function ManufMatch(ByVal iManufCode As Integer) As Boolean
         Try
 
-            ' On little-endian Windows this reads SelBytes(4) as the high byte and SelBytes(5) as
-            ' the low byte, and only FFFF as a whole is a wildcard.
-            Dim iSelManufCode As Integer = BitConverter.ToUInt16(m_ManufBytes, 0)
+            ' m_ManufBytes holds SelBytes(5), the high byte, first. Only FFFF as a whole is a
+            ' wildcard.
+            Dim iSelManufCode As Integer = CInt(m_ManufBytes(0)) * 256 + m_ManufBytes(1)
             If iSelManufCode = &HFFFF Then Return True ' wild card
             If iSelManufCode = iManufCode Then Return True
             Return False

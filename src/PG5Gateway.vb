@@ -243,7 +243,7 @@ Public Class PG5Gateway
             ' Tel is new after resetTelegram, so Response is already "" here.
             Tel.Response = ""                           'Clear old response if any
 
-            If setMBusTelegram() Then                  'There is a successful response
+            If setMBusTelegram(displayErr) Then                  'There is a successful response
                 'Successful response
                 _RxBufferStr = Tel.Response.Replace(" ", "")
                 Return True
@@ -507,7 +507,8 @@ Public Class PG5Gateway
                 RespCode = CInt(PG5Connector.MBus_GetHandshake)                     'Wait until done
                 Select Case RespCode
                     Case 112                                    'M-bus driver timeout occurred
-                        _RxBufferStr = "Terminated without response !"
+                        Tel.ErrorTxt = "Terminated without response !"
+                        _RxBufferStr = Tel.ErrorTxt
                         hResult = False
                         FinishedSession = True
                     Case 114                                    'Response frame not completed in requested time */

@@ -1214,7 +1214,7 @@ Public Class SAIA_PG5
                         Exit Function
                     End If
                     Gateway.DriverVers = PCDRegister(2)
-                    PCD.Baudrate = PCDRegister(4) Mod &H10000
+                    Gateway.Baudrate = PCDRegister(4) Mod &H10000
                     Ret_Long = PCDRegister(3)
                     ' Word 3 holds the channel type in its low 16 bits and the channel number in
                     ' its high 16 bits. For example, 000200E8h gives type 232 (RS 232) and channel

@@ -117,9 +117,8 @@ Partial Public Class frmScanner
                 parsed_value_set(5) = ReadIniFile(sImportsFile, "DataHeader", "MediumASC", "")
                 parsed_value_set(6) = ReadIniFile(sImportsFile, "Counter", "Telegram", "")
                 parsed_value_set(7) = ReadIniFile(sImportsFile, "Counter", "Comments", "")
-                ' No loop runs in this branch, so i is still 0 and the single device is stored
-                ' under key 0. This key is only used to build section names in the other format.
-                ImpCounters.Add(i, parsed_value_set)
+                ' The single device is stored under key 1, the first row of frmImports.
+                ImpCounters.Add(1, parsed_value_set)
             Else    '   Bad Imports/Exports file
                 Beep()
                 ' An empty name means the Application/Name key was missing.
@@ -308,7 +307,7 @@ Partial Public Class frmScanner
                     sDeviceDetails &= "Selection=" & selRec.Selection
                 Else
                     fDevDetails.Text = "Value details for value " & selRec.Posi & " (" & selRec.Manuf & ")"
-                    fDevDetails.lblDetails.Text = "Value details for value: " & selRec.Posi & " from ID " & selRec.ID & " (" & selRec.Manuf & ")"
+                    fDevDetails.lblDetails.Text = "Value details for value: " & selRec.Posi & " from ID " & selRec.ID.ToString("X") & " (" & selRec.Manuf & ")"
                     sDeviceDetails = "DataHex= " & selRec.DataField & vbNewLine
                     sDeviceDetails &= "VIFHex= " & selRec.VIFHex & vbNewLine
                     sDeviceDetails &= "DIFAsc= " & selRec.DIF & vbNewLine
@@ -551,6 +550,7 @@ Partial Public Class frmScanner
                 mBusCTRL.OPTVIF7CInterpretation = Scanner.OPTVIFC7Interpretation
                 WriteIniFile(SettingsFile, Scanner.Name, "DLMS_Requests", Scanner.DLMSRequests)
                 setReadTab()
+                Scanners(scanNum) = Scanner
 
             ElseIf Scanner.WinType = WindowType.Viewer Then
                 mBusCTRL.OPTVIF7CInterpretation = Scanner.OPTVIFC7Interpretation

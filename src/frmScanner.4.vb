@@ -122,6 +122,8 @@ Partial Public Class frmScanner
                 tssPG5Status.Text = ""
             Else
                 loadScanFile(Scanner.File)
+                ' loadScanFile takes the port from the data file.
+                If Scanner.WinType = modDeclaration.WindowType.Scanner Then AppMain.tbcMain.TabPages(sTabIndex).Text = Me.Text
             End If
 
             DLMSReadBuffer = ""

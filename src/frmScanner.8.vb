@@ -219,7 +219,7 @@ Partial Public Class frmScanner
     End Function
 
 
-    Private Sub dgwDevices_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub dgwDevices_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dgwDevices.SelectionChanged
         If resetGRid Then Exit Sub
 
         If dgwDevices.SelectedRows.Count = 0 OrElse dgwDevices.SelectedRows(0).Index < 0 Then

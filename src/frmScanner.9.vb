@@ -207,11 +207,11 @@ Partial Public Class frmScanner
                     setGatewayInfos()
                     setGatewayStatus()
 
-                    ' Only the PG5 path writes the updated Scanner back into Scanners.
-                    Scanners(scanNum) = Scanner
                 Else
                     Me.Text = "M-Bus Scanner"
                 End If
+                ' Scanner is a copy: rewriteSettings writes the settings file from Scanners.
+                Scanners(scanNum) = Scanner
             End If
         End If
 

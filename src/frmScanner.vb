@@ -861,6 +861,8 @@ Partial Public Class frmScanner
         'Selected
         '
         Me.Selected.HeaderText = "Sel"
+        Me.Selected.TrueValue = True
+        Me.Selected.FalseValue = False
         Me.Selected.Width = 30
         Me.Selected.Name = "Selected"
         '

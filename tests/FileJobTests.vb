@@ -31,14 +31,19 @@ Public Class FileJobTests
     End Sub
 
     ' Job 12: into a new viewer, Import > From File of an NG-MScan 2 data file (its meters ticked in
-    ' frmImports, comments kept) and Import > Telegram of a pasted body with the header added.
+    ' frmImports, comments kept) and of an M-Bus Scanner export (meter 3), and Import > Telegram of
+    ' a pasted body with the header added.
     <Test>
     Public Sub ImportsFromFileAndTelegram()
         main.mnuNewViewer.PerformClick()
         Dim v As frmScanner = Last()
-        Using pick = UiSupport.Answer("Imports M-Bus Counter", "Open", Sub(f) FileBox(f).Text = dir & "/a.ngmd"), tick = UiSupport.Answer("Imports Counter from", "OK")
-            v.FromFileToolStripMenuItem.PerformClick()
-        End Using
+        File.WriteAllText(dir & "/export.txt", String.Join(vbCrLf, "[Application]", "Name=M-Bus Scanner", "[Counter]", "Address=3", "Telegram=1", "[DataHeader]", "Identification=12345678",
+            "[Telegram1]", "Bytes=682D2D6808037278563412430401042A0000000406393000000C137856341212598F19026C0F334406102700001F0102031616", ""))
+        For Each name As String In {"a.ngmd", "export.txt"}
+            Using pick = UiSupport.Answer("Imports M-Bus Counter", "Open", Sub(f) FileBox(f).Text = dir & "/" & name), tick = UiSupport.Answer("Imports Counter from", "OK")
+                v.FromFileToolStripMenuItem.PerformClick()
+            End Using
+        Next
         Using UiSupport.Answer("Imports Counter Telegram", "OK", Sub(f)
                                                                      CType(f, frmImports).txbImportTelegram.Text = T5.Substring(8, T5.Length - 12)
                                                                      CType(f, frmImports).ckbAddHeader.Checked = True
@@ -46,9 +51,9 @@ Public Class FileJobTests
             v.TelegramToolStripMenuItem.PerformClick()
         End Using
         Dim rows As Hierarchy = GridOf(v).RowsHierarchy
-        Assert.AreEqual({"1", "2", "5"}, rows.Items.Select(Function(g) g.Caption.Split(" "c)(2)))
-        Assert.AreEqual({2, 3, 6}, rows.Items.Select(Function(g) g.Items.Count))
-        Assert.AreEqual("12345", rows.Items(2).Items(0).Cells(10).Value)
+        Assert.AreEqual({"1", "2", "3", "5"}, rows.Items.Select(Function(g) g.Caption.Split(" "c)(2)))
+        Assert.AreEqual({2, 3, 6, 6}, rows.Items.Select(Function(g) g.Items.Count))
+        Assert.AreEqual("12345", rows.Items(3).Items(0).Cells(10).Value)
         rows.SelectItem(rows.Items(0))
         Raise(GridOf(v), "OnClick")
         Assert.AreEqual("cellar", v.txbDeviceComments.Text)
@@ -81,6 +86,7 @@ Public Class FileJobTests
         Dim texts As String() = Application.OpenForms.OfType(Of frmShowValueDetails).Select(Function(f) f.txbValueDetails.Text).ToArray()
         Assert.That(texts(0), Does.Contain("Address= 2" & vbNewLine & "ID=87654321" & vbNewLine).And.Contain("Telegrams=2"))
         Assert.That(texts(1), Does.StartWith("DataHex= 04 13 39 30 00 00").And.Contain("Value= 12345" & vbNewLine))
+        Assert.That(Application.OpenForms.OfType(Of frmShowValueDetails).Last().lblDetails.Text, Does.Contain(" from ID 12345678 "))
     End Sub
 
     ' Job 16: AppMain's File > Save on a simulator tab writes its file again through

@@ -9,6 +9,7 @@ Public Class GatewayTests
     Private socat As System.Diagnostics.Process
     Private sim As CommManager
     Private gate As PG5Gateway
+    Private grid As New DataGridView
     Private ReadOnly startDir As String = CurDir()
 
     <OneTimeSetUp>
@@ -37,7 +38,6 @@ Public Class GatewayTests
         Dim bar As New ToolStrip
         bar.Items.Add(New ToolStripStatusLabel With {.Name = "tssStatus"})
         bar.Items.Add(New ToolStripStatusLabel With {.Name = "tssPG5Status"})
-        Dim grid As New DataGridView
         grid.Columns.Add("Time", "Time")
         grid.Columns.Add("Dir", "Dir")
         grid.Columns.Add("Telegram", "Telegram")
@@ -63,12 +63,17 @@ Public Class GatewayTests
         Assert.IsTrue(gate.sendREQUD2(5, True, True), gate.ErrorText)
         Assert.AreEqual(Telegram, gate.RxBufferStr)
         Assert.AreEqual("Channel 1", Gateway.Channel.Name)
+        Assert.AreEqual(2400, Gateway.Baudrate, "driver block word 4")
     End Sub
 
     <Test>
     Public Sub AddressWithoutMeterIsTerminatedWithoutResponse()
+        Dim errors As Func(Of String()) = Function() grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) CStr(r.Cells(1).Value) = "Err").Select(Function(r) CStr(r.Cells(2).Value)).ToArray()
+        Assert.IsFalse(gate.sendREQUD2(7, True, False))
+        Assert.IsEmpty(errors(), "a scan logs no error row")
         Assert.IsFalse(gate.sendLongFrame(&H53, 7, &H50))
         Assert.That(gate.RxBufferStr, Does.EndWith("Terminated without response !"))
+        Assert.AreEqual({"Terminated without response !"}, errors())
     End Sub
 
     ' Only "s.mbus.chanN.gatewaydb" lines with four fields are channels; N must be a driver's channel.

@@ -101,7 +101,8 @@ Public Class ScannerJobTests
     End Function
 
     ' Job 1: a first start opens Scanner_1 and writes the settings file; a start with a settings
-    ' file and a data file on the command line reads it and restores its windows.
+    ' file and a data file on the command line reads it and restores its windows; a start with only
+    ' a data file opens it as Viewer 1, which File > Exit writes to the settings file.
     <Test>
     Public Sub StartsFirstWithDefaultsThenFromTheCommandLine()
         Dim def As String = Path.Combine(DataDir, "NGMScan.ngms")
@@ -119,12 +120,16 @@ Public Class ScannerJobTests
             RunProgram(tabsOf, ini, data)
             Assert.AreEqual("M-Bus Scanner on COM7|M-Bus Viewer File : meter.ngmd", tabs)
             Assert.That(File.ReadAllText(Path.Combine(DataDir, "MBusLog.txt")), Does.Contain("Using passed settings file '" & ini & "'"))
+            File.Delete(def)
+            RunProgram(Sub(main) main.ExitToolStripMenuItem.PerformClick(), data)
+            Assert.That(File.ReadAllText(def), Does.Contain("Viewer=1").And.Contain("[Reader_1]" & vbCrLf & "WindowVisible=1" & vbCrLf & "WindowActivated=0" & vbCrLf & "File=" & data))
         Finally
             If saved IsNot Nothing Then File.WriteAllBytes(def, saved) Else File.Delete(def)
         End Try
     End Sub
 
-    ' Job 3: a primary scan of a short range lists the meters found.
+    ' Job 3: a primary scan of a short range lists the meters found; Select None, then Select All,
+    ' checks them all again; a row chosen gives its address to the Read and Send tabs.
     <Test>
     Public Sub PrimaryScanFillsTheDeviceList()
         Dim found As String = ""
@@ -134,9 +139,13 @@ Public Class ScannerJobTests
                 scan.nudScanStart.Value = 1
                 scan.nudScanEnd.Value = 3
                 scan.btnScan.PerformClick()
-                found = String.Join("|", scan.dgwDevices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(1).Value & " " & r.Cells(2).Value))
+                scan.UnselectAllToolStripMenuItem.PerformClick()
+                scan.SelectAllToolStripMenuItem.PerformClick()
+                scan.dgwDevices.Rows(1).Selected = True
+                found = String.Join("|", scan.dgwDevices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value & " " & r.Cells(1).Value & " " & r.Cells(2).Value))
+                found &= "|" & scan.nudReadStart.Value & " " & scan.txbSndPriAdd.Text
             End Sub)
-        Assert.AreEqual("1 12345678|2 87654321", found)
+        Assert.AreEqual("True 1 12345678|True 2 87654321|2 2", found)
     End Sub
 
     ' Job 4: a range read with SND_NKE and Get All shows the values grouped per meter, Max/Min in
@@ -212,10 +221,11 @@ Public Class ScannerJobTests
     End Sub
 
     ' Jobs 6 and 7: Tools > COM Port and Tools > Settings of the scanner's menu, OK, write their
-    ' values to the settings file.
+    ' values to the settings file, and they stay there when the program rewrites it at Exit.
     <Test>
     Public Sub PortAndAdvancedSettingsAreSaved()
-        Dim tab As String = ""
+        Dim tab As String = "", modemLines As String = ""
+        Dim saved As Func(Of String, String, String) = Function(sec, key) LogFileModule.ReadIniFile(ini, sec, key)
         WithScannerAndSimulator(
             Sub(scan)
                 Using UiSupport.Answer("COM port settings", "OK",
@@ -240,10 +250,12 @@ Public Class ScannerJobTests
                     scan.tsmScannerSettings.PerformClick()
                 End Using
                 tab = CType(scan.ParentForm, AppMain).tbcMain.TabPages(0).Text
+                ' RTS and DTR are not rewritten at Exit.
+                modemLines = saved("Scanner_1", "RTS") & saved("Scanner_1", "DTR")
+                GetType(AppMain).GetMethod("rewriteSettings", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(scan.ParentForm, Nothing)
             End Sub)
-        Assert.AreEqual("M-Bus Scanner on COM5", tab)
-        Dim saved As Func(Of String, String, String) = Function(sec, key) LogFileModule.ReadIniFile(ini, sec, key)
-        Assert.AreEqual({"5", "9600", "1", "2", "2", "1", "0", "0", "1", "1"}, {"COM", "Baudrate", "DLMS_ComPort", "Timeout", "Repetition", "RTS", "DTR", "ConnectionType", "DLMS_Requests", "SendCFieldStartValue53"}.Select(Function(k) saved("Scanner_1", k)).ToArray())
+        Assert.AreEqual({"M-Bus Scanner on COM5", "10"}, {tab, modemLines})
+        Assert.AreEqual({"5", "9600", "1", "2", "2", "0", "1", "1"}, {"COM", "Baudrate", "DLMS_ComPort", "Timeout", "Repetition", "ConnectionType", "DLMS_Requests", "SendCFieldStartValue53"}.Select(Function(k) saved("Scanner_1", k)).ToArray())
         Assert.AreEqual({"3000", "4", "1"}, {"Timeout", "Repetition", "KeepAlive"}.Select(Function(k) saved("Gateway_1", k)).ToArray())
     End Sub
 
