@@ -328,12 +328,15 @@ Public Class CommManager
 #Region "DISPLAY DATA"
     <STAThread()> _
     Private Sub DisplayStatus(ByVal type As MessageType, ByVal msg As String)
-        ' DoStatus reads _msg and _type, so both must hold the values to show before this call.
+        ' DoStatus reads _msg and _type, so both take the values to show before this call.
+        _type = type
+        _msg = msg
         _displayStatus.Invoke(New EventHandler(AddressOf DoStatus))
     End Sub
     <STAThread()> _
     Private Sub DisplayData(ByVal type As MessageType, ByVal sTel As String)
         _Telegram = sTel
+        _type = type
         ' Invoke runs DoDisplay on the grid's UI thread and waits for it; DoDisplay reads the text
         ' from _Telegram and the row kind from the _type field.
         _displayGrid.Invoke(New EventHandler(AddressOf DoDisplay))
@@ -384,7 +387,13 @@ Public Class CommManager
             _msg = comPort.PortName + " closed at " & DateTime.Now
             _type = MessageType.Normal
             DisplayStatus(_type, _msg)
-            comPort.Close()
+            ' A receive thread may be waiting in DisplayData for this UI thread while Close waits
+            ' for that thread, so the port closes on another thread while this one handles messages.
+            Dim closer As New Thread(AddressOf comPort.Close)
+            closer.Start()
+            While Not closer.Join(10)
+                Application.DoEvents()
+            End While
         End If
     End Sub
 
@@ -445,9 +454,13 @@ Public Class CommManager
     End Sub
     Private Sub comPort_Timeout()
         Try
+            ' Elapsed runs on a pool thread, so it waits for the frame being assembled.
+            COMSemaphore.WaitOne()
             resetTelegram()
             DisplayData(MessageType.Error, "Timeout")
         Catch f As Exception
+        Finally
+            COMSemaphore.Release()
         End Try
     End Sub
 
@@ -558,7 +571,8 @@ EndReceive:
                         Case MBusStatus.SendData
                             DisplayData(MessageType.Incoming, Tel.Telegram)
                             getDataToSend()
-                            SendResponse()
+                            ' No reply is sent when no telegram was prepared for the request.
+                            If Not IsNothing(txBuffer) Then SendResponse()
                         Case MBusStatus.NoReply
                             DisplayData(MessageType.Incoming, Tel.Telegram)
                         Case MBusStatus.NoAddress
@@ -799,6 +813,7 @@ EndReceive:
     Private Sub getDataToSend()
         Dim rec As MBusRecord
         Dim lastTel As Boolean = False
+        txBuffer = Nothing
         Try
             If Not (IsNothing(_Counters)) Then
                 If (Tel.Address = &HFE) Then
@@ -910,8 +925,8 @@ EndReceive:
             txBuffer(lenTel - 1) = CUInt(&H16)
 
         Catch wert As Exception
-
-
+            txBuffer = Nothing
+            LogFileModule.newLogEvent(LogFileModule.LogTypes.EROR, "prepareTxBuffer error: " & wert.Message, "")
         End Try
     End Sub
 #End Region
@@ -928,36 +943,35 @@ EndReceive:
         Try
             ' build a message string
             If _displayGrid.Rows.Count > 1000 Then _displayGrid.Rows.RemoveAt(0)
-            ' The grid shows 12-hour "hh" time without AM/PM; the log entry below uses 24-hour
-            ' time with milliseconds.
+            ' The grid shows 24-hour time; the log entry below adds the date and milliseconds.
             _TimeStamp = Now
             Select Case _type
                 Case MessageType.Incoming
                     msgStr = "RX " & _Telegram
-                    _displayGrid.Rows.Add(_TimeStamp.ToString("hh:mm:ss"), "RX", _Telegram)
+                    _displayGrid.Rows.Add(_TimeStamp.ToString("HH:mm:ss"), "RX", _Telegram)
                     _displayGrid.Item(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Green
                     _displayGrid.Item(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Green
 
                 Case MessageType.Outgoing
                     msgStr = "TX " & _Telegram
-                    _displayGrid.Rows.Add(_TimeStamp.ToString("hh:mm:ss"), "TX", _Telegram)
+                    _displayGrid.Rows.Add(_TimeStamp.ToString("HH:mm:ss"), "TX", _Telegram)
                     _displayGrid.Item(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Blue
                     _displayGrid.Item(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Blue
 
                 Case MessageType.NotAddressed
                     msgStr = "RX " & _Telegram
-                    _displayGrid.Rows.Add(_TimeStamp.ToString("hh:mm:ss"), "RX", _Telegram)
+                    _displayGrid.Rows.Add(_TimeStamp.ToString("HH:mm:ss"), "RX", _Telegram)
                     _displayGrid.Item(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Gray
                     _displayGrid.Item(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Gray
 
                 Case MessageType.[Error]
                     msgStr = "Err " & _Telegram
-                    _displayGrid.Rows.Add(_TimeStamp.ToString("hh:mm:ss"), "Err", _Telegram)
+                    _displayGrid.Rows.Add(_TimeStamp.ToString("HH:mm:ss"), "Err", _Telegram)
                     _displayGrid.Item(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Red
                     _displayGrid.Item(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Red
                 Case MessageType.Warning
                     msgStr = "War " & _Telegram
-                    _displayGrid.Rows.Add(_TimeStamp.ToString("hh:mm:ss"), "War", _Telegram)
+                    _displayGrid.Rows.Add(_TimeStamp.ToString("HH:mm:ss"), "War", _Telegram)
                     _displayGrid.Item(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Orange
                     _displayGrid.Item(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Orange
 

@@ -786,29 +786,29 @@ Public Class PG5Gateway
             Select Case _type
                 Case MessageType.Incoming                       'Incoming telegrams in green
                     SerialMonitorText = "RX " & _Telegram
-                    ' The grid shows a 12-hour time with no AM/PM. The log line below uses 24-hour
-                    ' time with milliseconds.
-                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("hh:mm:ss"), "RX", _Telegram})
+                    ' The grid shows a 24-hour time. The log line below adds the date and
+                    ' milliseconds.
+                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("HH:mm:ss"), "RX", _Telegram})
                     _displayGrid(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Green
                     _displayGrid(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Green
                 Case MessageType.Outgoing                       'Outgoing telegrams in blue
                     SerialMonitorText = "TX " & _Telegram
-                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("hh:mm:ss"), "TX", _Telegram})
+                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("HH:mm:ss"), "TX", _Telegram})
                     _displayGrid(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Blue
                     _displayGrid(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Blue
                 Case MessageType.NotAddressed                   'Incorrectly addressed response telegrams (foreign ID or no response)
                     SerialMonitorText = "RX " & _Telegram
-                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("hh:mm:ss"), "RX", _Telegram})
+                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("HH:mm:ss"), "RX", _Telegram})
                     _displayGrid(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Gray
                     _displayGrid(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Gray
                 Case MessageType.Error                          'Error messages in red
                     SerialMonitorText = "Err " & _Telegram
-                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("hh:mm:ss"), "Err", _Telegram})
+                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("HH:mm:ss"), "Err", _Telegram})
                     _displayGrid(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Red
                     _displayGrid(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Red
                 Case MessageType.Warning                        'Warnings (not yet used) go in Orange
                     SerialMonitorText = "War " & _Telegram
-                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("hh:mm:ss"), "War", _Telegram})
+                    _displayGrid.Rows.Add(New Object() {_TimeStamp.ToString("HH:mm:ss"), "War", _Telegram})
                     _displayGrid(1, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Orange
                     _displayGrid(2, _displayGrid.Rows.Count - 1).Style.ForeColor = Color.Orange
                 Case Else       'Empty red message

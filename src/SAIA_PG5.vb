@@ -321,7 +321,7 @@ Public Class SAIA_PG5
     Private Declare Function PcdRdSystemInfo Lib "ScommDll52.dll" (ByVal ConnNum As Integer, ByVal Type As Integer, ByRef lpDataSrc As PCD_INFO, ByVal cDataSrc As Integer, ByRef lpDataDst As PCD_INFO, ByRef lpcDataDst As Integer) As Integer
     Private Declare Function PcdGetOnboardInfo Lib "Sload52.dll" Alias "_PcdGetOnboardInfo@8" (ByVal ConnNum As Integer, ByRef PCD_INFO As PCD_ONBOARDINFO) As Integer
 
-    Private Declare Function PcdConnectionDialog Lib "ScommUsr52.dll" (ByVal hParentWnd As Integer, ByVal PCDOPENDATA As tagPCDOPENDATA) As Integer
+    Private Declare Function PcdConnectionDialog Lib "ScommUsr52.dll" (ByVal hParentWnd As Integer, ByRef PCDOPENDATA As tagPCDOPENDATA) As Integer
     Private Declare Function PcdRdByte Lib "ScommDll52.dll" (ByVal ConnNum As Integer, ByVal Addresss As Integer, ByVal Number As Integer, ByRef lpcDataDst As RegisterToBytes) As Integer
 
 
@@ -406,12 +406,13 @@ Public Class SAIA_PG5
             End If
             If Not MoveCurDirToPG5() Then Exit Function
 
-            If Ret_Long Then Ret_Long = PcdRdChanSetupFromIniEx(iniFile, iniFile, iniSection, PCDOPENDATA)
+            If Not PG5AddOn OrElse Ret_Long <> 0 Then Ret_Long = PcdRdChanSetupFromIniEx(iniFile, iniFile, iniSection, PCDOPENDATA)
             If Ret_Long = 0 Then
                 DLLLoaded = True
             Else
                 Call COM_ERROR_HANDLER(Ret_Long)
                 PCD.ErrMsg = "Read Channel Settings Error : " & Err.Description
+                Exit Function
             End If
             If Not PG5AddOn Then
                 If PcdWrChanSetupToIni(SettingsFile, "GoOnline", PCDOPENDATA) <> 0 Then
@@ -453,7 +454,7 @@ Public Class SAIA_PG5
             Dim AddrNum As String
             Dim DBchannel As MBus_Channel
             If IO.File.Exists(PG5Projectdir) Then
-                Dim PG5SystemFile As New IO.StreamReader(PG5Projectdir, Encoding.Default)
+                Using PG5SystemFile As New IO.StreamReader(PG5Projectdir, Encoding.Default)
                 While PG5SystemFile.Peek() > 0
                     ligne = PG5SystemFile.ReadLine()
                     If ligne.StartsWith("s.mbus.chan") Then
@@ -471,7 +472,7 @@ Public Class SAIA_PG5
                             ' it is converted, and non-numeric text throws, so the function
                             ' returns False.
                             Select Case AddrNum
-                                Case 0, 1001.1002
+                                Case 0, 1001, 1002
                                     DBchannel.Number = 0
                                 Case 1 To 6, 102 To 131, 2000 To 2010
                                     DBchannel.Number = AddrNum
@@ -489,6 +490,7 @@ Public Class SAIA_PG5
                         End If
                     End If
                 End While
+                End Using
                 If Gateway.channels.Count = 0 Then
                     PCD.ErrMsg = "No M-Bus Channel in the current PG5 project !"
                     Exit Function
@@ -680,6 +682,7 @@ Public Class SAIA_PG5
                 Ret_Long = PcdRdStatus(NewConnection, 0, sPCD_Status)
                 If Ret_Long = 0 Then
                     PCD.Status = sPCD_Status
+                    PCD.Station = stn
                     If PCD.TraceEvent Then Call AddNewEvent("PcdSetStation " & stn & " OK.")
                     Return True
                 End If

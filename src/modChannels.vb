@@ -12,7 +12,7 @@ Module modChannels
             sy5file = Path.Combine(sy5file, "_System.sy5")
 
             If File.Exists(sy5file) Then
-                Dim FReader As StreamReader = New StreamReader(sy5file, Encoding.Default)
+                Using FReader As StreamReader = New StreamReader(sy5file, Encoding.Default)
 
                 Dim LineText As String
                 Dim LineDataArray() As String
@@ -48,15 +48,15 @@ Module modChannels
                                     End If
                                 End If
                                 channel.DBAddress = LineDataArray(3)
-                                ' Keyed by the symbol text, so a repeated channel throws and the
+                                ' Keyed by the whole symbol, so a repeated symbol throws and the
                                 ' whole load fails.
-                                Gateway.channels.Add(channel, chnumber, Nothing)
+                                Gateway.channels.Add(channel, LineDataArray(0), Nothing)
                             End If
                         End If
                     End If
                 End While
 
-                FReader.Close()
+                End Using
             Else
                 PCD.ErrMsg = "Invalid _System.sy5 file : " & sy5file
                 Return False

@@ -88,8 +88,13 @@ Public Class GatewayTests
             Assert.AreEqual("4003", Gateway.Channel.DBAddress)
             Assert.IsFalse(New SAIA_PG5().getChannelSymbol(Project("B", "s.mbus.chan9.gatewaydb DB - 4009")))
             Assert.That(PCD.ErrMsg, Does.StartWith("Invalid Channel symbol num (9)"))
+            ' A channel and an IP channel with the same digit are two channels.
+            SettingsFile = Project("D", "s.mbus.chan3.gatewaydb DB - 4003", "s.mbus.chanip3.gatewaydb DB - 4103")
+            Assert.IsTrue(getChannelsSymbol(), PCD.ErrMsg)
+            Assert.AreEqual(2, Gateway.channels.Count)
         Finally
             Gateway = saved
+            SettingsFile = dir & "/NGMScan.ngms"
         End Try
     End Sub
 
