@@ -1128,7 +1128,7 @@ Public Class AppMain
                 ' Visible is always 1 here, so every viewer gets a tab.
                 .Window.Visible = 1
                 .Window.Activated = Val(LogFileModule.ReadIniFile(SettingsFile, .Name, "WindowActivated", 0))
-                .Window.State = Val(LogFileModule.ReadIniFile(SettingsFile, .Name, "WindowActivated", 0))
+                .Window.State = Val(LogFileModule.ReadIniFile(SettingsFile, .Name, "WindowState", 0))
                 ' Missing or malformed location and size parts throw during conversion and are
                 ' ignored, keeping the previous values.
                 DefWinPos = LogFileModule.ReadIniFile(SettingsFile, .Name, "WindowLocation", "0,0").Split(",")
@@ -1251,8 +1251,7 @@ Public Class AppMain
     '
     Private Sub rewriteSettings()
         Try
-            Dim ApplSettings As StreamWriter
-            ApplSettings = New StreamWriter(SettingsFile, False)
+            Using ApplSettings As New StreamWriter(SettingsFile, False)
             ' write NG-MScan section with layout data
             ApplSettings.WriteLine("[NG-MScan]")
             ' The StreamWriter replaces the whole file. Any section not written below, such as one
@@ -1332,7 +1331,7 @@ Public Class AppMain
                 End If
             Next
             ' The writer must be closed before WriteIniFile updates the same file below.
-            ApplSettings.Close()
+            End Using
 
             ' write window state
             Dim wDummy As String

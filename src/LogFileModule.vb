@@ -82,6 +82,7 @@ Module LogFileModule
             ' Released in Finally so a failed write does not block later callers. Write errors are
             ' dropped, so logging never throws to the caller.
             Try
+                If NewFile IsNot Nothing Then NewFile.Dispose()
                 LogSemaphore.Release()
             Catch lsex As SemaphoreFullException
 

@@ -153,6 +153,7 @@ Public Class MBusCounter
             m_DevName = ""
         Catch e As Exception
             MsgBox("Error : " & e.Message)
+            Throw
         End Try
     End Sub
 

@@ -258,6 +258,7 @@ Public Class MBusRecord
             m_DevName = ""
         Catch ex As Exception
             MsgBox("Error : " & ex.Message)
+            Throw
         End Try
     End Sub
 

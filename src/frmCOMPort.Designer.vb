@@ -127,7 +127,7 @@ Partial Class frmCOMPort
         'cmbTimeout
         '
         Me.cmbTimeout.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbTimeout.Items.AddRange(New Object() {"Short", "Medium", "Long", "Very long"})
+        Me.cmbTimeout.Items.AddRange(New Object() {"Short", "Medium", "Long", "Very long", "Longest"})
         Me.cmbTimeout.Location = New System.Drawing.Point(110, 73)
         Me.cmbTimeout.Name = "cmbTimeout"
         Me.cmbTimeout.Size = New System.Drawing.Size(80, 21)

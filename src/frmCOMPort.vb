@@ -11,7 +11,7 @@ Public Class frmCOMPort
         cmbBaudrate.SelectedIndex = If(iBaud < 0, 3, iBaud)
         ckbDLMS.Checked = Scanner.Port.bDLMS
         ' Profiles 0..3; frmScanner.setCOMPort resets any other value to 0.
-        If Scanner.Port.Timeout < 0 Or Scanner.Port.Timeout > 3 Then cmbTimeout.SelectedIndex = 0 Else cmbTimeout.SelectedIndex = Scanner.Port.Timeout
+        If Scanner.Port.Timeout < 0 Or Scanner.Port.Timeout > 4 Then cmbTimeout.SelectedIndex = 0 Else cmbTimeout.SelectedIndex = Scanner.Port.Timeout
         nudRepetition.Value = Math.Max(0, Math.Min(3, Scanner.Port.Repetition))
         ckbRTS.Checked = (Scanner.Port.RTS <> 0)
         ckbDTR.Checked = (Scanner.Port.DTR <> 0)

@@ -92,12 +92,10 @@ Public Class frmImports
                         Dim AD As Integer = CInt(dgwImports.Rows(x).Cells("DeviceAdd").Value)
 
                         tt = dgwImports.Rows(x).Cells("Comments").Value.ToString
-                        If tt.Length Then
-                            ' Row x is written back to key x + 1, so the rows must have been added
-                            ' from keys 1 to n in order. Slot 7 is the Comments column and slot 0
-                            ' the Import tick, matching the grid's column order.
-                            ImpCounters(x + 1).SetValue(tt, 7)
-                        End If
+                        ' Row x is written back to key x + 1, so the rows must have been added
+                        ' from keys 1 to n in order. Slot 7 is the Comments column and slot 0
+                        ' the Import tick, matching the grid's column order.
+                        ImpCounters(x + 1).SetValue(tt, 7)
 
                         ' This stops at the first address clash and keeps the dialog open. Rows
                         ' before it have already been flagged.
@@ -142,9 +140,12 @@ Public Class frmImports
                         Exit Sub
                     End If
                     ' The length field counts body bytes. For example, 20 hex characters give 10
-                    ' bytes, written "0A" twice in the header. A body over 255 bytes gives three
-                    ' digits here.
+                    ' bytes, written "0A" twice in the header; it holds at most 255.
                     z = z \ 2
+                    If z > 255 Then
+                        MsgBox("Invalid telegram : longer than 255 bytes !", MsgBoxStyle.Exclamation, "M-Bus Import")
+                        Exit Sub
+                    End If
                     strLen = z.ToString("X2")
                     crc = 0
                     For y = 0 To z - 1

@@ -29,8 +29,8 @@ Partial Public Class frmScanner
             End If
 
             ' Oldest rows are dropped from the top so that, after the add below, the grid holds at
-            ' most NumOfRows rows.
-            Do While dgvTelegrams.Rows.Count >= NumOfRows
+            ' most NumOfRows rows, and at least the new one.
+            Do While dgvTelegrams.Rows.Count >= NumOfRows AndAlso dgvTelegrams.Rows.Count > 0
                 dgvTelegrams.Rows.RemoveAt(0)
             Loop
 
@@ -46,9 +46,9 @@ Partial Public Class frmScanner
 
                 Case MessageType.Incoming
                     sRow = "RX " & sPayload
-                    ' The grid shows a 12-hour clock with no AM/PM, while the log line below uses
-                    ' 24-hour time with milliseconds.
-                    dgvTelegrams.Rows.Add(timeStamp.ToString("hh:mm:ss"), "RX", sPayload)
+                    ' The grid shows a 24-hour clock, while the log line below adds the date and
+                    ' milliseconds.
+                    dgvTelegrams.Rows.Add(timeStamp.ToString("HH:mm:ss"), "RX", sPayload)
                     ' Rows.Count - 1 is the row just added, which holds only while rows are
                     ' appended at the end.
                     dgvTelegrams.Item(1, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Green
@@ -56,25 +56,25 @@ Partial Public Class frmScanner
 
                 Case MessageType.Outgoing
                     sRow = "TX " & sPayload
-                    dgvTelegrams.Rows.Add(timeStamp.ToString("hh:mm:ss"), "TX", sPayload)
+                    dgvTelegrams.Rows.Add(timeStamp.ToString("HH:mm:ss"), "TX", sPayload)
                     dgvTelegrams.Item(1, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Blue
                     dgvTelegrams.Item(2, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Blue
 
                 Case MessageType.DLMS_Incoming
                     sRow = "DLMS RX " & sTelegram
-                    dgvTelegrams.Rows.Add(timeStamp.ToString("hh:mm:ss"), "DLMS RX", sTelegram)
+                    dgvTelegrams.Rows.Add(timeStamp.ToString("HH:mm:ss"), "DLMS RX", sTelegram)
                     dgvTelegrams.Item(1, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Green
                     dgvTelegrams.Item(2, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Green
 
                 Case MessageType.DLMS_Outgoing
                     sRow = "DLMS TX " & sTelegram
-                    dgvTelegrams.Rows.Add(timeStamp.ToString("hh:mm:ss"), "DLMS TX", sTelegram)
+                    dgvTelegrams.Rows.Add(timeStamp.ToString("HH:mm:ss"), "DLMS TX", sTelegram)
                     dgvTelegrams.Item(1, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Blue
                     dgvTelegrams.Item(2, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Blue
 
                 Case MessageType.Error
                     sRow = "Err " & sTelegram
-                    dgvTelegrams.Rows.Add(timeStamp.ToString("hh:mm:ss"), "Err", sTelegram)
+                    dgvTelegrams.Rows.Add(timeStamp.ToString("HH:mm:ss"), "Err", sTelegram)
                     dgvTelegrams.Item(1, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Red
                     dgvTelegrams.Item(2, dgvTelegrams.Rows.Count - 1).Style.ForeColor = Color.Red
 

@@ -326,7 +326,7 @@ Partial Public Class frmScanner
 
                 fDevDetails.txbValueDetails.Text = sDeviceDetails
                 fDevDetails.txbValueDetails.Focus()
-                fDevDetails.txbValueDetails.Select(fDevDetails.Text.Length, 0)
+                fDevDetails.txbValueDetails.Select(fDevDetails.txbValueDetails.Text.Length, 0)
                 fDevDetails.Show()
 
             Else

@@ -56,7 +56,7 @@ Partial Public Class frmScanner
                 Scanner.TelInterval = Val(ReadIniFile(sFile, "Settings", "TelInterval", ""))
                 Scanner.GetAll = Val(ReadIniFile(sFile, "Settings", "GetAll", ""))
                 Scanner.ShowAll = Val(ReadIniFile(sFile, "Settings", "ShowAll", ""))
-                Scanner.ScanAdd = Val(ReadIniFile(sFile, "Settings", "ScanAdd", ""))
+                Scanner.ScanAdd = ReadIniFile(sFile, "Settings", "ScanAdd", "")
                 Scanner.ReadAdd = Val(ReadIniFile(sFile, "Settings", "ReadAdd", ""))
                 Scanner.ConnectionType = Val(ReadIniFile(sFile, "Settings", "ConnectionType", ""))
 
@@ -103,7 +103,7 @@ Partial Public Class frmScanner
             ' ----------------------------------
             lblMoreData.Text = ""
             txbTelInterval.Text = Scanner.TelInterval
-            txbReadAdd.Text = 0
+            txbReadAdd.Text = Scanner.ReadAdd
 
             If Scanner.GetAll Then
                 ckbGetAll.Checked = True
@@ -164,11 +164,11 @@ Partial Public Class frmScanner
                         dgwDevices.Rows.Add(Convert.ToBoolean(Val(sDevs(0))), sDevs(1), sDevs(2), sDevs(3), sDevs(4), sDevs(5))
                     Next
 
+                    dgwDevices.ClearSelection()
                     If sList.Length > 1 Then
                         dgwDevices.Rows(Convert.ToInt32(sList(1))).Selected = True
                     End If
                     dgwDevices.Enabled = False
-                    dgwDevices.ClearSelection()
                 End If
 
                 ' Val turns a missing Scan key into 0, so the loop is skipped and no scans are

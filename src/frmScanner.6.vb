@@ -42,6 +42,9 @@ Partial Public Class frmScanner
                 ' =========================
                 resetDevicesGrid()
 
+                ' This clamp makes the range run at least once, with one address, instead of
+                ' skipping the loop; the progress bar below needs it too.
+                If nudScanStart.Value > nudScanEnd.Value Then nudScanEnd.Value = nudScanStart.Value
                 pgbScan.Minimum = CInt(nudScanStart.Value)
                 ' The loop sets Value to address + 1, so Maximum must be End + 1 or the last
                 ' address would overflow the bar. For example, a scan of 0..250 needs Maximum 251.
@@ -57,10 +60,6 @@ Partial Public Class frmScanner
                     pgbScan.Style = ProgressBarStyle.Blocks
 
                     mBusCTRL.OPTAutoREQUD2 = 0
-
-                    ' This clamp makes the range run at least once, with one address, instead of
-                    ' skipping the loop.
-                    If nudScanStart.Value > nudScanEnd.Value Then nudScanEnd.Value = nudScanStart.Value
 
                     For MBusAddress = CInt(nudScanStart.Value) To CInt(nudScanEnd.Value)
 
@@ -255,6 +254,7 @@ Partial Public Class frmScanner
             ' =========================
             resetDevicesGrid()
 
+            If nudScanStart.Value > nudScanEnd.Value Then nudScanEnd.Value = nudScanStart.Value
             pgbScan.Minimum = CInt(nudScanStart.Value)
             pgbScan.Maximum = CInt(nudScanEnd.Value + 1)
             pgbScan.Value = CInt(nudScanStart.Value)
@@ -271,8 +271,6 @@ Partial Public Class frmScanner
                 pgbScan.Style = ProgressBarStyle.Blocks
 
                 mBusCTRL.OPTAutoREQUD2 = 0
-
-                If nudScanStart.Value > nudScanEnd.Value Then nudScanEnd.Value = nudScanStart.Value
 
                 ' The range is logged after the start/end clamp above, so the log shows the
                 ' addresses actually scanned.
@@ -388,9 +386,9 @@ Partial Public Class frmScanner
             mBusCTRL.COMRTSOption = Scanner.Port.RTS
             mBusCTRL.COMDTROption = Scanner.Port.DTR
 
-            ' Any stored timeout profile outside 0..3 is reset to profile 0 and written back to
+            ' Any stored timeout profile outside 0..4 is reset to profile 0 and written back to
             ' the settings.
-            If scanner.Port.Timeout < 0 Or scanner.Port.Timeout > 3 Then scanner.Port.Timeout = 0
+            If scanner.Port.Timeout < 0 Or scanner.Port.Timeout > 4 Then scanner.Port.Timeout = 0
             Select Case scanner.Port.Timeout
                 Case 0 ' initial value
                     mBusCTRL.COMTimeout = 330

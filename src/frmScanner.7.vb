@@ -130,6 +130,7 @@ Partial Public Class frmScanner
                 pgbRead.Maximum = endAddress - startAddress + 1
                 pgbRead.Enabled = True
                 txbReadAdd.Text = ""
+                btnRead.Enabled = False
                 btnStopRead.Enabled = True
                 stopRead = False
                 readCount = 0
@@ -160,8 +161,8 @@ Partial Public Class frmScanner
                 ' read, and empty for the device list.
                 Scanner.ScanAdd = CStr(startAddress) & "," & CStr(endAddress)
                 For address = startAddress To endAddress
-                    ' This is checked only between addresses. readMBUsDevice clears stopRead
-                    ' itself when it catches the stop during a read.
+                    ' This is checked between addresses; a stop that readMBUsDevice caught during
+                    ' a read is still set here.
                     If stopRead Then
                         stopRead = False
                         lblMoreData.Text = "Data read stopped !"
@@ -186,6 +187,7 @@ Partial Public Class frmScanner
                 pgbRead.Maximum = selCount
                 pgbRead.Enabled = True
                 txbReadAdd.Text = ""
+                btnRead.Enabled = False
                 btnStopRead.Enabled = True
                 stopRead = False
                 readCount = 0
@@ -626,12 +628,10 @@ Partial Public Class frmScanner
             Return False
         End Try
         Return False
-' Reached only through GoTo, since every path above returns first. A stop handled here is cleared
-' and reported as True, so the caller's loop then sees stopRead as False and goes on to the next
-' address.
+' Reached only through GoTo, since every path above returns first. A stop handled here is reported
+' as True and stays set, so the caller's loop ends at the next address.
 readStopped:
         If stopRead Then
-            stopRead = False
             lblMoreData.Text = "Data read stopped !"
             addTelegram(Now, MessageType.Error, "Read stopped by the user !")
             Return True

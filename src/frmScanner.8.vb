@@ -316,8 +316,9 @@ Partial Public Class frmScanner
                 End If
 
                 tssScannerStatus.Text = "Scanner file saved"
+                Return True
             End If
-            Return True
+            Return False
 
         Catch ex As Exception
             newLogEvent(LogTypes.EROR, "SaveScannerFile error: " & ex.Message, "")
@@ -329,9 +330,10 @@ Partial Public Class frmScanner
 
     Private Function SaveDataFile(ByVal sFileName As String) As Boolean
         Dim sPrevUsers As String = GetPrevPG5Users(sFileName, 5)
-        Dim Writer As New StreamWriter(sFileName, False, System.Text.Encoding.Default)
+        Dim Writer As StreamWriter = Nothing
         Dim nbTel As Integer
         Try
+            Writer = New StreamWriter(sFileName, False, System.Text.Encoding.Default)
             ' Save the current views order
             getViews()
             SaveDir = Path.GetDirectoryName(sFileName)
@@ -346,7 +348,7 @@ Partial Public Class frmScanner
             Writer.WriteLine("Version=" & String.Format("{0}.{1}.{2:000}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build))
             Writer.WriteLine("FileVersion=008")
             Writer.WriteLine("FileType=Scanner/Viewer")
-            Writer.WriteLine("TimeStamp=" & Format(Now, "dd.MM.yyyy hh:mm:ss"))
+            Writer.WriteLine("TimeStamp=" & Format(Now, "dd.MM.yyyy HH:mm:ss"))
             Writer.WriteLine("PG5User=" & sPrevUsers & PG5User)
             Writer.WriteLine("PG5Version=" & sPG5Version)
             Writer.WriteLine("")
@@ -424,7 +426,7 @@ Partial Public Class frmScanner
         Catch ex As Exception
             Return False
         Finally
-            Writer.Close()
+            If Writer IsNot Nothing Then Writer.Close()
             WriteIniFile(sFileName, "Devices", "Scan", nbTel)
         End Try
 

@@ -43,7 +43,7 @@ Partial Public Class frmScanner
                         If String.Compare(sRetVal, PG5User, True) = 0 Then
                             sRetVal = ""
                             n = 0
-                        ElseIf sRetVal.EndsWith(PG5User) Then
+                        ElseIf sRetVal.EndsWith("; " & PG5User) Then
                             ' Strips the current PG5User together with its "; " separator, e.g.
                             ' "A; B" with PG5User "B" gives length 4 - (1 + 2) = 1, so "A"
                             ' remains. EndsWith is case-sensitive, unlike the compare above.

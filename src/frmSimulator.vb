@@ -172,7 +172,7 @@ Public Class frmSimulator
             Writer.WriteLine("Version=" & String.Format("{0}.{1}.{2:000}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build))
             Writer.WriteLine("FileVersion=" & FileVersion)
             Writer.WriteLine("FileType=Scanner/Viewer")
-            Writer.WriteLine("TimeStamp=" & Format(Now, "dd.MM.yyyy hh:mm:ss"))
+            Writer.WriteLine("TimeStamp=" & Format(Now, "dd.MM.yyyy HH:mm:ss"))
             Writer.WriteLine("PG5User=" & PG5User)
             Writer.WriteLine("PG5Version=" & sPG5Version)
             Writer.WriteLine("")

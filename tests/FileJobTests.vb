@@ -28,6 +28,11 @@ Public Class FileJobTests
         rows.SelectItem(rows.Items(0))
         Raise(GridOf(v), "OnClick")
         Assert.AreEqual({"Boiler", "line 1" & Environment.NewLine & "line 2"}, {v.txbDeviceName.Text, v.txbDeviceComments.Text})
+        ' A file that can no longer be written: the viewer's File > Save says so.
+        File.Delete(dir & "/b.ngmd")
+        Directory.CreateDirectory(dir & "/b.ngmd")
+        v.tsmScanMenuSave.PerformClick()
+        Assert.AreEqual("Failed to save Scanner file !", v.tssScannerStatus.Text)
     End Sub
 
     ' Job 12: into a new viewer, Import > From File of an NG-MScan 2 data file (its meters ticked in

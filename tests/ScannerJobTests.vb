@@ -144,8 +144,13 @@ Public Class ScannerJobTests
                 scan.dgwDevices.Rows(1).Selected = True
                 found = String.Join("|", scan.dgwDevices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value & " " & r.Cells(1).Value & " " & r.Cells(2).Value))
                 found &= "|" & scan.nudReadStart.Value & " " & scan.txbSndPriAdd.Text
+                ' A start above the end scans the start address alone.
+                scan.nudScanStart.Value = 2
+                scan.nudScanEnd.Value = 1
+                scan.btnScan.PerformClick()
+                found &= "|" & String.Join(",", scan.dgwDevices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(1).Value))
             End Sub)
-        Assert.AreEqual("True 1 12345678|True 2 87654321|2 2", found)
+        Assert.AreEqual("True 1 12345678|True 2 87654321|2 2|2", found)
     End Sub
 
     ' Job 4: a range read with SND_NKE and Get All shows the values grouped per meter, Max/Min in
@@ -183,6 +188,55 @@ Public Class ScannerJobTests
         Next
         Assert.That(colours, Does.Contain(Color.Aqua.ToArgb()).And.Contain(Color.Tomato.ToArgb()))
         Assert.That(log, Does.Contain("TX 10 40 01 41 16" & vbLf & "RX E5").And.Contain("RX " & T1).And.Contain("RX " & T2a).And.Contain("RX " & T2b))
+    End Sub
+
+    ' Job 4: Stop, clicked while a meter of a range is read, ends the range there; Read stays
+    ' disabled while the range runs.
+    <Test>
+    Public Sub StopEndsARangeRead()
+        Dim log As String() = Nothing, readEnabled As Boolean = True
+        WithScannerAndSimulator(
+            Sub(scan)
+                scan.tbcScanner.SelectedIndex = 1
+                scan.ckbSendNKE.Checked = False
+                scan.ckbGetAll.Checked = True
+                scan.nudReadStart.Value = 2
+                scan.nudReadEnd.Value = 3
+                Using stopper As New Windows.Forms.Timer With {.Interval = 20}
+                    AddHandler stopper.Tick, Sub()
+                                                 If scan.txbReadAdd.Text <> "2" Then Return
+                                                 stopper.Stop()
+                                                 readEnabled = scan.btnRead.Enabled
+                                                 scan.btnStopRead.PerformClick()
+                                             End Sub
+                    stopper.Start()
+                    scan.btnRead.PerformClick()
+                End Using
+                log = LogOf(scan.dgvTelegrams)
+            End Sub)
+        Assert.IsFalse(readEnabled)
+        Assert.That(log, Does.Contain("Err Read stopped by the user !"))
+        Assert.IsEmpty(log.Where(Function(l) l.StartsWith("TX 10 ") AndAlso l.Substring(9, 2) = "03"), "no request to address 3")
+    End Sub
+
+    ' The telegram log fitted to the window: a log too low for one row still shows the newest
+    ' telegram.
+    <Test>
+    Public Sub FittedLogKeepsTheNewestTelegram()
+        Dim log As String() = Nothing
+        WithScannerAndSimulator(
+            Sub(scan)
+                scan.tsmAdjustToWindowHight.PerformClick()
+                scan.dgvTelegrams.Dock = DockStyle.None
+                scan.dgvTelegrams.Height = scan.dgvTelegrams.ColumnHeadersHeight
+                scan.tbcScanner.SelectedIndex = 2
+                scan.cmbSndFunction.SelectedIndex = 0
+                scan.rbtSndPriAdd.Checked = True
+                scan.txbSndPriAdd.Text = "1"
+                scan.btnSndData.PerformClick()
+                log = LogOf(scan.dgvTelegrams)
+            End Sub)
+        Assert.AreEqual({"RX E5"}, log)
     End Sub
 
     ' Job 5: each send function's frame reaches the meters' end of the line, to a primary address,
@@ -224,7 +278,7 @@ Public Class ScannerJobTests
     ' values to the settings file, and they stay there when the program rewrites it at Exit.
     <Test>
     Public Sub PortAndAdvancedSettingsAreSaved()
-        Dim tab As String = "", modemLines As String = ""
+        Dim tab As String = "", modemLines As String = "", answerTimeout As Integer
         Dim saved As Func(Of String, String, String) = Function(sec, key) LogFileModule.ReadIniFile(ini, sec, key)
         WithScannerAndSimulator(
             Sub(scan)
@@ -233,7 +287,7 @@ Public Class ScannerJobTests
                         f.nudCOM.Value = 5
                         f.cmbBaudrate.SelectedItem = "9600"
                         f.ckbDLMS.Checked = True
-                        f.cmbTimeout.SelectedIndex = 2
+                        f.cmbTimeout.SelectedIndex = f.cmbTimeout.Items.Count - 1   ' the longest profile
                         f.nudRepetition.Value = 2
                         f.ckbRTS.Checked = True
                         f.nudPG5Timeout.Value = 3000
@@ -242,6 +296,10 @@ Public Class ScannerJobTests
                     End Sub)
                     scan.tsmScannerCOMPort.PerformClick()
                 End Using
+                ' A read sets the control's timeouts from the profile (COM5 is not there).
+                scan.tbcScanner.SelectedIndex = 1
+                scan.btnRead.PerformClick()
+                answerTimeout = CType(GetType(frmScanner).GetField("mBusCTRL", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(scan), MBUSRACX4CTRLLib.MBusRacX4).COMTimeout
                 Using UiSupport.Answer("Advanced settings", "OK",
                     Sub(f As frmAdvSettings)
                         f.ckbDLMSRequests.Checked = True
@@ -255,7 +313,8 @@ Public Class ScannerJobTests
                 GetType(AppMain).GetMethod("rewriteSettings", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(scan.ParentForm, Nothing)
             End Sub)
         Assert.AreEqual({"M-Bus Scanner on COM5", "10"}, {tab, modemLines})
-        Assert.AreEqual({"5", "9600", "1", "2", "2", "0", "1", "1"}, {"COM", "Baudrate", "DLMS_ComPort", "Timeout", "Repetition", "ConnectionType", "DLMS_Requests", "SendCFieldStartValue53"}.Select(Function(k) saved("Scanner_1", k)).ToArray())
+        Assert.AreEqual(10000, answerTimeout)
+        Assert.AreEqual({"5", "9600", "1", "4", "2", "0", "1", "1"}, {"COM", "Baudrate", "DLMS_ComPort", "Timeout", "Repetition", "ConnectionType", "DLMS_Requests", "SendCFieldStartValue53"}.Select(Function(k) saved("Scanner_1", k)).ToArray())
         Assert.AreEqual({"3000", "4", "1"}, {"Timeout", "Repetition", "KeepAlive"}.Select(Function(k) saved("Gateway_1", k)).ToArray())
     End Sub
 
