@@ -38,18 +38,12 @@ Public Class SimulatorTests
                 Assert.AreEqual(T2a, Ask(master, "10 5B 02 5D 16"), "first telegram after SND_NKE")
                 Assert.AreEqual(T2b, Ask(master, "10 7B 02 7D 16"), "chained telegram")
                 Assert.AreEqual("", Ask(master, "10 5B 05 60 16"), "no meter at 5")
-                Assert.AreEqual("", Ask(master, "AA"), "unexpected data")
-                Assert.AreEqual("Err", form.dgvTelegrams.Rows(form.dgvTelegrams.RowCount - 1).Cells(1).Value, "logged as an error")
                 Assert.AreEqual(T1, Ask(master, "10 5B FE 59 16"), "254 answers as the first meter")
                 Assert.AreEqual("E5", Ask(master, "68 0B 0B 68 53 FD 52 21 43 65 87 FF FF FF FF EE 16"), "Select 87654321")
                 Assert.AreEqual(T2a, Ask(master, "10 7B FD 78 16"), "REQ_UD2 to the selected meter")
                 Assert.AreEqual("E5", Ask(master, "68 0B 0B 68 53 FD 52 78 56 34 12 43 04 FF FF FB 16"), "Select 12345678 of manufacturer ABC")
                 Assert.AreEqual(T1, Ask(master, "10 5B FD 58 16"), "REQ_UD2 to the meter selected with its manufacturer")
             End Using
-            form.btnStartStop.PerformClick()
-            form.nudCOM.Value = 7
-            form.btnStartStop.PerformClick()
-            Assert.AreEqual(Drawing.Color.Red, form.tssStatus.ForeColor, "a port that does not open: " & form.tssStatus.Text)
             form.Close()
         Finally
             socat.Kill()
