@@ -10,7 +10,7 @@ Public Class frmCOMPort
         ' A rate not in the list shows 2400.
         cmbBaudrate.SelectedIndex = If(iBaud < 0, 3, iBaud)
         ckbDLMS.Checked = Scanner.Port.bDLMS
-        ' Profiles 0..3; frmScanner.setCOMPort resets any other value to 0.
+        ' Profiles 0..4; frmScanner.setCOMPort resets any other value to 0.
         If Scanner.Port.Timeout < 0 Or Scanner.Port.Timeout > 4 Then cmbTimeout.SelectedIndex = 0 Else cmbTimeout.SelectedIndex = Scanner.Port.Timeout
         nudRepetition.Value = Math.Max(0, Math.Min(3, Scanner.Port.Repetition))
         ckbRTS.Checked = (Scanner.Port.RTS <> 0)
