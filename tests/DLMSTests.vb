@@ -1,7 +1,7 @@
 Imports System.Diagnostics
 Imports System.Threading
 
-' The DLMS read (job 8) through ClassDLMS, against the meter stand-in (bin/DLMSMeter.exe, address
+' The DLMS read through ClassDLMS, against the meter stand-in (bin/DLMSMeter.exe, address
 ' 12345678) on a pty pair: COM1 is the scanner's end, COM2 the meter's. Needs socat, and the
 ' serial-line stand-in preloaded (LD_PRELOAD=bin/libserialline.so) for SerialPort to open a pty.
 <TestFixture>

@@ -35,7 +35,7 @@ Public Class FileJobTests
         Assert.AreEqual("Failed to save Scanner file !", v.tssScannerStatus.Text)
     End Sub
 
-    ' Job 12: into a new viewer, Import > From File of an NG-MScan 2 data file (its meters ticked in
+    ' Into a new viewer, Import > From File of an NG-MScan 2 data file (its meters ticked in
     ' frmImports, comments kept) and of an M-Bus Scanner export (meter 3), and Import > Telegram of
     ' a pasted body with the header added.
     <Test>
@@ -64,7 +64,7 @@ Public Class FileJobTests
         Assert.AreEqual("cellar", v.txbDeviceComments.Text)
     End Sub
 
-    ' Job 13: Export > To CSV File, a line per value.
+    ' Export > To CSV File, a line per value.
     <Test>
     Public Sub ExportsValuesToCsv()
         Dim v As frmScanner = Open(main.OpenAsReaderToolStripMenuItem, "a.ngmd")
@@ -78,7 +78,7 @@ Public Class FileJobTests
         Assert.That(lines(5), Does.StartWith("87654321;2;ABC;Heat (outlet);0;0;0;OK (0);100000;"))
     End Sub
 
-    ' Job 14: the value grid's Show Details on a meter's row, then on a value's row.
+    ' The value grid's Show Details on a meter's row, then on a value's row.
     <Test>
     Public Sub ShowsMeterAndValueDetails()
         Dim v As frmScanner = Open(main.OpenAsReaderToolStripMenuItem, "a.ngmd")
@@ -94,7 +94,7 @@ Public Class FileJobTests
         Assert.That(Application.OpenForms.OfType(Of frmShowValueDetails).Last().lblDetails.Text, Does.Contain(" from ID 12345678 "))
     End Sub
 
-    ' Job 16: AppMain's File > Save on a simulator tab writes its file again through
+    ' AppMain's File > Save on a simulator tab writes its file again through
     ' frmSimulator.SaveSimulatorFile.
     <Test>
     Public Sub SimulatorSavesItsFile()

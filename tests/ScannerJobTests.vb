@@ -100,7 +100,7 @@ Public Class ScannerJobTests
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value) & " " & CStr(r.Cells(2).Value).Trim()).ToArray()
     End Function
 
-    ' Job 1: a first start opens Scanner_1 and writes the settings file; a start with a settings
+    ' A first start opens Scanner_1 and writes the settings file; a start with a settings
     ' file and a data file on the command line reads it and restores its windows; a start with only
     ' a data file opens it as Viewer 1, which File > Exit writes to the settings file.
     <Test>
@@ -128,7 +128,7 @@ Public Class ScannerJobTests
         End Try
     End Sub
 
-    ' Job 3: a primary scan of a short range lists the meters found; Select None, then Select All,
+    ' A primary scan of a short range lists the meters found; Select None, then Select All,
     ' checks them all again; a row chosen gives its address to the Read and Send tabs.
     <Test>
     Public Sub PrimaryScanFillsTheDeviceList()
@@ -153,7 +153,7 @@ Public Class ScannerJobTests
         Assert.AreEqual("True 1 12345678|True 2 87654321|2 2|2", found)
     End Sub
 
-    ' Job 4: a range read with SND_NKE and Get All shows the values grouped per meter, Max/Min in
+    ' A range read with SND_NKE and Get All shows the values grouped per meter, Max/Min in
     ' aqua and Error in red, and the telegrams in the log.
     <Test>
     Public Sub RangeReadShowsTheValuesPerMeter()
@@ -190,7 +190,7 @@ Public Class ScannerJobTests
         Assert.That(log, Does.Contain("TX 10 40 01 41 16" & vbLf & "RX E5").And.Contain("RX " & T1).And.Contain("RX " & T2a).And.Contain("RX " & T2b))
     End Sub
 
-    ' Job 4: Stop, clicked while a meter of a range is read, ends the range there; Read stays
+    ' Stop, clicked while a meter of a range is read, ends the range there; Read stays
     ' disabled while the range runs.
     <Test>
     Public Sub StopEndsARangeRead()
@@ -239,7 +239,7 @@ Public Class ScannerJobTests
         Assert.AreEqual({"RX E5"}, log)
     End Sub
 
-    ' Job 5: each send function's frame reaches the meters' end of the line, to a primary address,
+    ' Each send function's frame reaches the meters' end of the line, to a primary address,
     ' 254, 255 and a secondary address through a Select.
     <Test>
     Public Sub SendFunctionsPutTheirFramesOnTheLine()
@@ -318,7 +318,7 @@ Public Class ScannerJobTests
         Assert.AreEqual({"3000", "4", "1"}, {"Timeout", "Repetition", "KeepAlive"}.Select(Function(k) saved("Gateway_1", k)).ToArray())
     End Sub
 
-    ' Job 19: while a scan runs, closing the main window and the scanner's File > Exit are refused.
+    ' While a scan runs, closing the main window and the scanner's File > Exit are refused.
     <Test>
     Public Sub ClosingIsRefusedWhileAScanRuns()
         Dim refused As Boolean
