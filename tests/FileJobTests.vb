@@ -6,7 +6,7 @@ Imports VIBlend.WinForms.DataGridView
 Public Class FileJobTests
     Inherits FileWorkplace
 
-    ' Jobs 9 and 10: a meter named and commented in a viewer, saved with AppMain's File > Save As,
+    ' A meter named and commented in a viewer, saved with AppMain's File > Save As,
     ' the file opened again from the recent list as a viewer.
     <Test>
     Public Sub SavedFileReopensAsViewerWithNameAndComments()

@@ -274,7 +274,7 @@ Public Class ScannerJobTests
             "RX 68 05 05 68 73 02 51 01 23 EA 16"}, received.Where(Function(l) l.StartsWith("RX")).ToArray())
     End Sub
 
-    ' Jobs 6 and 7: Tools > COM Port and Tools > Settings of the scanner's menu, OK, write their
+    ' Tools > COM Port and Tools > Settings of the scanner's menu, OK, write their
     ' values to the settings file, and they stay there when the program rewrites it at Exit.
     <Test>
     Public Sub PortAndAdvancedSettingsAreSaved()
