@@ -244,8 +244,8 @@ Public Class CommManager
         COMSemaphore = New Semaphore(1, 1)
         _TelePnt = New Dictionary(Of Integer, Integer)
         ' Telegram pointers for the FD and FE addresses start at 1.
-        _TelePnt.Add(CInt(&HFD), 1)
-        _TelePnt.Add(CInt(&HFE), 1)
+        _TelePnt.Add(&HFD, 1)
+        _TelePnt.Add(&HFE, 1)
     End Sub
 #End Region
 
@@ -275,8 +275,7 @@ Public Class CommManager
             DisplayData(_type, _Telegram)
         Catch frmtEx As FormatException
             _type = MessageType.Error
-            Dim errText As String = frmtEx.Message
-            DisplayData(_type, errText)
+            DisplayData(_type, frmtEx.Message)
         End Try
     End Sub
 #End Region
@@ -400,19 +399,19 @@ Public Class CommManager
 #End Region
 
 #Region "SET PORT PROPERTIES METHOD"
-    Public Sub SetParityValues(ByVal obj As Object)
+    Public Sub SetParityValues(ByVal combo As Object)
         For Each str As String In [Enum].GetNames(GetType(IO.Ports.Parity))
-            DirectCast(obj, ComboBox).Items.Add(str)
+            DirectCast(combo, ComboBox).Items.Add(str)
         Next
     End Sub
-    Public Sub SetStopBitValues(ByVal obj As Object)
+    Public Sub SetStopBitValues(ByVal combo As Object)
         For Each str As String In [Enum].GetNames(GetType(IO.Ports.StopBits))
-            DirectCast(obj, ComboBox).Items.Add(str)
+            DirectCast(combo, ComboBox).Items.Add(str)
         Next
     End Sub
-    Public Sub SetPortNameValues(ByVal obj As Object)
+    Public Sub SetPortNameValues(ByVal combo As Object)
         For Each str As String In SerialPort.GetPortNames()
-            DirectCast(obj, ComboBox).Items.Add(str)
+            DirectCast(combo, ComboBox).Items.Add(str)
         Next
     End Sub
 #End Region
@@ -438,7 +437,7 @@ Public Class CommManager
                 testMBusTelegram()
             Case Else
                 ' handle text based data
-                Dim str As String = comPort.ReadExisting()
+                comPort.ReadExisting()
                 _type = MessageType.Incoming
                 DisplayData(_type, "Unknow Transmission Type !") ' write to the terminal window
         End Select
@@ -493,7 +492,7 @@ Public Class CommManager
                         Tel.Length = Tel.Data.Length
                         ' Fewer than 5 bytes: stay Listening and append the rest from the next
                         ' DataReceived event, unless the timer discards them first.
-                        If (Tel.Length < CInt(5)) Then
+                        If (Tel.Length < 5) Then
                             Tel.Status = MBusStatus.Listening
                             GoTo EndReceive
                         Else
@@ -534,7 +533,7 @@ Terminated:
                 Next
                 If (Tel.Frame = MBusFrame.Short) Then
                     'expect length Tel.Length = 5
-                    If (Tel.Length >= CInt(5)) Then
+                    If (Tel.Length >= 5) Then
                         ' Length is cut to 5 while extra bytes stay in Data; checkTelegram reads
                         ' only the first five, but the displayed text is built from all of Data.
                         Tel.Length = 5
@@ -544,7 +543,7 @@ Terminated:
                 Else
                     ' Byte 1 holds the L field, so the expected size is known only once at least
                     ' three bytes are in.
-                    If (Tel.Length > CInt(2)) Then
+                    If (Tel.Length > 2) Then
                         tot = (Tel.Data(1))
                         ' A long frame is 68 L L 68, then L bytes, checksum and stop, so it is
                         ' complete at L + 6 bytes; for L = 0x0B that is 17 bytes. Bytes beyond
@@ -566,7 +565,7 @@ EndReceive:
                         Case MBusStatus.SendACK
                             DisplayData(MessageType.Incoming, Tel.Telegram)
                             txBuffer = New Byte(0) {}
-                            txBuffer(0) = CUInt(&HE5)
+                            txBuffer(0) = &HE5
                             SendResponse()
                         Case MBusStatus.SendData
                             DisplayData(MessageType.Incoming, Tel.Telegram)
@@ -611,7 +610,7 @@ EndReceive:
                     LogFileModule.newLogEvent(LogFileModule.LogTypes.WARN, "checkTelegram: " & Tel.ErrorTxt, "")
                     Return False
                 End If
-                If (Tel.Length <> CInt(5)) Then
+                If (Tel.Length <> 5) Then
                     Tel.Status = MBusStatus.Error
                     Tel.ErrorTxt = "Invalid Telegram Length"
                     LogFileModule.newLogEvent(LogFileModule.LogTypes.WARN, "checkTelegram: " & Tel.ErrorTxt, "")
@@ -726,8 +725,8 @@ EndReceive:
                 Tel.Status = MBusStatus.NoReply
             End If
             Return True
-        Catch eab As Exception
-            Tel.ErrorTxt = "checkTelegram Error : " + eab.Message
+        Catch ex As Exception
+            Tel.ErrorTxt = "checkTelegram Error : " + ex.Message
             Tel.Status = MBusStatus.Error
             Return False
         End Try
@@ -743,21 +742,21 @@ EndReceive:
             ' 68 0B 0B 68 53 FD 52 44796502 4904 40 81 16
             ' 1     2     3     4     5     6 7        11     12    13 14
             If Tel.Data(1) = 11 Then
-                If CInt(Tel.Data(5)) = CInt(&HFD) Then
-                    If Tel.Data(6) = CInt(&H52) Or Tel.Data(6) = CInt(&H38) Then
+                If CInt(Tel.Data(5)) = &HFD Then
+                    If Tel.Data(6) = &H52 Or Tel.Data(6) = &H38 Then
                         Dim dataArr(7) As Byte
                         Array.Copy(Tel.Data, 7, dataArr, 0, 8)
                         Selection = New MBusSelection(dataArr)
 
                         ' A new selection restarts its telegram sequence at 1.
-                        TelePnt(CInt(&HFD)) = 1
+                        TelePnt(&HFD) = 1
 
                         Return True
                     End If
                 End If
             End If
             Return False
-        Catch adfg As Exception
+        Catch ex As Exception
             Return False
         End Try
     End Function
@@ -770,12 +769,12 @@ EndReceive:
     Private Function UsedAddress(ByVal Add As Integer) As Boolean
         Dim rec As MBusRecord
         Try
-            If (Add = CInt(&HFE)) Then
+            If (Add = &HFE) Then
                 Return True
-            ElseIf (Add = CInt(&HFF)) Then
+            ElseIf (Add = &HFF) Then
                 Tel.Status = MBusStatus.NoReply
                 Return False
-            ElseIf (Add = CInt(&HFD)) Then
+            ElseIf (Add = &HFD) Then
                 If Not (IsNothing(_Counters)) Then
                     For Each rec In _Counters
                         If (rec.Bytes.Length <> 0) Then
@@ -803,8 +802,8 @@ EndReceive:
                 Tel.Status = MBusStatus.NoAddress
                 Return False
             End If
-        Catch eabc As Exception
-            Tel.ErrorTxt = "checkTelegram Error : " + eabc.Message
+        Catch ex As Exception
+            Tel.ErrorTxt = "checkTelegram Error : " + ex.Message
             Tel.Status = MBusStatus.Error
             Return False
         End Try
@@ -820,7 +819,7 @@ EndReceive:
                     rec = CType(_Counters.Item(1), MBusRecord)
                     Tel.Address = rec.Address
                 End If
-                If Tel.Address = CInt(&HFD) Then
+                If Tel.Address = &HFD Then
                     For Each rec In _Counters
                         If (rec.Bytes.Length <> 0) Then
                             If (Selection.matches(rec) = True) Then
@@ -829,7 +828,7 @@ EndReceive:
                                 ' sequence. It is copied onto the selected meter's primary address
                                 ' here and copied back below, so both entries are equal after each
                                 ' reply.
-                                _TelePnt(Tel.Address) = _TelePnt(CInt(&HFD))
+                                _TelePnt(Tel.Address) = _TelePnt(&HFD)
                                 ' With several telegrams per meter the pointer runs from 1 to
                                 ' TeleMax, and the first record whose TeleNum is at least the
                                 ' pointer answers. For TeleMax 3 the pointer goes 1→2, then 2→3,
@@ -851,7 +850,7 @@ EndReceive:
                                     _TelePnt(Tel.Address) = 1
                                     lastTel = True
                                 End If
-                                _TelePnt(CInt(&HFD)) = _TelePnt(Tel.Address)
+                                _TelePnt(&HFD) = _TelePnt(Tel.Address)
                                 prepareTxBuffer(rec, lastTel)
                                 Exit For
                             End If
@@ -887,8 +886,8 @@ EndReceive:
                     Next
                 End If
             End If
-        Catch agag As Exception
-            LogFileModule.newLogEvent(LogFileModule.LogTypes.EROR, "getDataToSend error: " & agag.Message, "")
+        Catch ex As Exception
+            LogFileModule.newLogEvent(LogFileModule.LogTypes.EROR, "getDataToSend error: " & ex.Message, "")
         End Try
     End Sub
 
@@ -922,11 +921,11 @@ EndReceive:
                 txBuffer(i) = byteBuf
             Next
             txBuffer(lenTel - 2) = cs
-            txBuffer(lenTel - 1) = CUInt(&H16)
+            txBuffer(lenTel - 1) = &H16
 
-        Catch wert As Exception
+        Catch ex As Exception
             txBuffer = Nothing
-            LogFileModule.newLogEvent(LogFileModule.LogTypes.EROR, "prepareTxBuffer error: " & wert.Message, "")
+            LogFileModule.newLogEvent(LogFileModule.LogTypes.EROR, "prepareTxBuffer error: " & ex.Message, "")
         End Try
     End Sub
 #End Region

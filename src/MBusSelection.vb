@@ -22,8 +22,7 @@ Public Class MBusSelection
     Dim m_MedByte As Byte
 
     Public Sub New()
-        Dim SelBytes() As Byte = New Byte(7) {}
-        InitializeArrays(SelBytes)
+        InitializeArrays(New Byte(7) {})
     End Sub
     Public Sub New(ByVal SelBytes() As Byte)
         InitializeArrays(SelBytes)
@@ -165,13 +164,12 @@ Public Class MBusSelection
             Return False
         End Try
     End Function
-    Private Function MediaMatch(ByVal iMeida As String) As Boolean
-        Dim iGen As Integer = 0
+    Private Function MediaMatch(ByVal sMedia As String) As Boolean
         Try
 
             If m_MedByte = &HFF Then Return True ' wild card
             ' A non-numeric medium throws here and is caught, so it never matches.
-            If m_MedByte = CDbl(iMeida) Then Return True
+            If m_MedByte = CDbl(sMedia) Then Return True
             Return False
         Catch ex As Exception
             Return False

@@ -74,9 +74,9 @@ Public Class frmImports
     End Sub
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
 
-        Dim x, y, i, z, crc As Integer
-        Dim tt, strLen As String
-        Dim obj As Object
+        Dim x, y, iByte, iLen, crc As Integer
+        Dim strLen As String
+        Dim counterItem As Object
         Dim localcnt As MBusRecord
 
         Try
@@ -91,16 +91,15 @@ Public Class frmImports
                         Dim ID As Integer = CInt(dgwImports.Rows(x).Cells("DeviceId").Value)
                         Dim AD As Integer = CInt(dgwImports.Rows(x).Cells("DeviceAdd").Value)
 
-                        tt = dgwImports.Rows(x).Cells("Comments").Value.ToString
                         ' Row x is written back to key x + 1, so the rows must have been added
                         ' from keys 1 to n in order. Slot 7 is the Comments column and slot 0
                         ' the Import tick, matching the grid's column order.
-                        ImpCounters(x + 1).SetValue(tt, 7)
+                        ImpCounters(x + 1).SetValue(dgwImports.Rows(x).Cells("Comments").Value.ToString, 7)
 
                         ' This stops at the first address clash and keeps the dialog open. Rows
                         ' before it have already been flagged.
-                        For Each obj In localCounters
-                            localcnt = CType(obj, MBusRecord)
+                        For Each counterItem In localCounters
+                            localcnt = CType(counterItem, MBusRecord)
                             If localcnt.Address = AD Then
                                 ' A record with an empty Bytes array does not block the import.
                                 If localcnt.Bytes.Length Then
@@ -134,27 +133,27 @@ Public Class frmImports
                 ImpTelegram = ImpTelegram.Replace(vbTab, "")
 
                 If Me.ckbAddHeader.Checked Then
-                    z = ImpTelegram.Length  ' Count number of characters
-                    If z Mod 2 Then
+                    iLen = ImpTelegram.Length  ' Count number of characters
+                    If iLen Mod 2 Then
                         MsgBox("Invalid telegram : length is odd !", MsgBoxStyle.Exclamation, "M-Bus Import")
                         Exit Sub
                     End If
                     ' The length field counts body bytes. For example, 20 hex characters give 10
                     ' bytes, written "0A" twice in the header; it holds at most 255.
-                    z = z \ 2
-                    If z > 255 Then
+                    iLen = iLen \ 2
+                    If iLen > 255 Then
                         MsgBox("Invalid telegram : longer than 255 bytes !", MsgBoxStyle.Exclamation, "M-Bus Import")
                         Exit Sub
                     End If
-                    strLen = z.ToString("X2")
+                    strLen = iLen.ToString("X2")
                     crc = 0
-                    For y = 0 To z - 1
+                    For y = 0 To iLen - 1
                         ' A non-hex pair throws here and is reported by the handler below, leaving
                         ' the dialog open.
-                        i = System.Convert.ToByte(ImpTelegram.Substring(y * 2, 2), 16)
+                        iByte = System.Convert.ToByte(ImpTelegram.Substring(y * 2, 2), 16)
                         ' The checksum is the sum of the body bytes modulo 256, without the
                         ' header. For example, F0 20 gives 10.
-                        crc += i
+                        crc += iByte
                         crc = crc Mod 256
                     Next
 

@@ -5,7 +5,6 @@ Public Class frmMBusChannel
     Friend Sub SelectChannel()
         Me.lblMBusDrivers.Text = "You have more that one M-Bus Driver in the current PG5 project."
         Me.cmbChannel.Items.Clear()
-        Dim iDefaultCh As Integer = -1
         Me.cmbChannel.DataSource = Gateway.channels
         Me.cmbChannel.ValueMember = "Number"
         Me.cmbChannel.DisplayMember = "Name"

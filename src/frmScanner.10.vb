@@ -302,7 +302,6 @@ Partial Public Class frmScanner
         ' This local hides the form-level devInd, so the counter used for imports is not touched
         ' here.
         Dim devInd As Integer
-        Dim Name As String
         Dim tmpRecord As MBusRecord
 
         Try
@@ -338,7 +337,6 @@ Partial Public Class frmScanner
             For Each tmpRecord In Records
                 If tmpRecord.DeviceIndex = devInd Then
                     gpbDeviceComments.Enabled = True
-                    Name = tmpRecord.DataKey
                     gpbDeviceComments.Text = "Counter " & tmpRecord.Address & " Name / Comment"
                     txbDeviceComments.Text = tmpRecord.Comments
                     txbDeviceName.Text = tmpRecord.DeviceName
@@ -373,7 +371,6 @@ Partial Public Class frmScanner
     Private Sub StoreDevComment()
         Dim devInd As Integer
         Dim Index As Integer
-        Dim Name As String
         Dim tmpRecord As MBusRecord
 
         Try
@@ -392,7 +389,6 @@ Partial Public Class frmScanner
             End If
             For Each tmpRecord In Records
                 If tmpRecord.DeviceIndex = devInd Then
-                    Name = tmpRecord.DataKey
                     gpbDeviceComments.Text = "Counter " & tmpRecord.Address & " Name / Comment"
                     tmpRecord.Comments = txbDeviceComments.Text
                     tmpRecord.DeviceName = txbDeviceName.Text

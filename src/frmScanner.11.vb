@@ -48,7 +48,7 @@ Partial Public Class frmScanner
         ' version, 5 medium, 6 telegram count, 7 comments.
         Dim parsed_value_set(7) As String
         Dim IsNGMacrosCounter As Boolean
-        Dim applicationName As String = Nothing
+        Dim sIniValue As String = Nothing
         Dim str_parsed(1) As String
         Dim nbTelegrams As Integer
         Dim valueCount As Integer
@@ -62,9 +62,9 @@ Partial Public Class frmScanner
             ImpCounters = New Dictionary(Of Integer, String())
 
             '   Load standard information
-            applicationName = ReadIniFile(sImportsFile, "Application", "Name", "")
+            sIniValue = ReadIniFile(sImportsFile, "Application", "Name", "")
             ' This is a substring match, and it is tested before the M-Bus Scanner name.
-            If applicationName.Contains("NG-MScan 2") Then   '   Load the exported counters of NG-MScan Application
+            If sIniValue.Contains("NG-MScan 2") Then   '   Load the exported counters of NG-MScan Application
                 '-------------------------------------------------------------------------------------------------------------------
                 '   Load the NG-MScan counters
                 '-------------------------------------------------------------------------------------------------------------------
@@ -77,22 +77,22 @@ Partial Public Class frmScanner
                     parsed_value_set(0) = "True"
                     parsed_value_set(1) = ReadIniFile(sImportsFile, "Scan_" & i, "Address", "")
                     parsed_value_set(2) = ReadIniFile(sImportsFile, "Scan_" & i, "ID", "")
-                    applicationName = ReadIniFile(sImportsFile, "Scan_" & i, "ManufacturerAsc", "")
-                    If applicationName.Contains("->") Then
+                    sIniValue = ReadIniFile(sImportsFile, "Scan_" & i, "ManufacturerAsc", "")
+                    If sIniValue.Contains("->") Then
                         ' Text of the form "x -> name" keeps only the part after the first ">",
                         ' trimmed.
-                        str_parsed = applicationName.Split(">")
+                        str_parsed = sIniValue.Split(">")
                         parsed_value_set(3) = str_parsed(1).Trim
                     Else
-                        parsed_value_set(3) = applicationName
+                        parsed_value_set(3) = sIniValue
                     End If
                     parsed_value_set(4) = ReadIniFile(sImportsFile, "Scan_" & i, "Generation", "")
-                    applicationName = ReadIniFile(sImportsFile, "Scan_" & i, "MediumAsc", "")
-                    If applicationName.Contains("->") Then
-                        str_parsed = applicationName.Split(">")
+                    sIniValue = ReadIniFile(sImportsFile, "Scan_" & i, "MediumAsc", "")
+                    If sIniValue.Contains("->") Then
+                        str_parsed = sIniValue.Split(">")
                         parsed_value_set(5) = str_parsed(1).Trim
                     Else
-                        parsed_value_set(5) = applicationName
+                        parsed_value_set(5) = sIniValue
                     End If
                     ' Val returns 0 for a missing or non-numeric count, so no telegrams are read
                     ' for that device.
@@ -100,7 +100,7 @@ Partial Public Class frmScanner
                     parsed_value_set(7) = ReadIniFile(sImportsFile, "Scan_" & i, "Comments", "")
                     ImpCounters.Add(i, parsed_value_set)
                 Next i
-            ElseIf applicationName.Contains("M-Bus Scanner") Then   '   Load the exported M-Bus Scanner
+            ElseIf sIniValue.Contains("M-Bus Scanner") Then   '   Load the exported M-Bus Scanner
                 '-------------------------------------------------------------------------------------------------------------------
                 '   Load the M-Bus Scanner counters
                 '-------------------------------------------------------------------------------------------------------------------
@@ -108,10 +108,10 @@ Partial Public Class frmScanner
                 k = Val(ReadIniFile(sImportsFile, "Devices", "Scan", ""))
                 parsed_value_set(0) = "True"
                 parsed_value_set(1) = Val(ReadIniFile(sImportsFile, "Counter", "Address", ""))
-                applicationName = ReadIniFile(sImportsFile, "DataHeader", "Identification", "")
+                sIniValue = ReadIniFile(sImportsFile, "DataHeader", "Identification", "")
                 ' Identification is parsed as hexadecimal. Text that is not hex throws and returns
                 ' False through the Catch.
-                parsed_value_set(2) = Convert.ToInt32(applicationName, 16)
+                parsed_value_set(2) = Convert.ToInt32(sIniValue, 16)
                 parsed_value_set(3) = ReadIniFile(sImportsFile, "DataHeader", "ManufacturerASC", "")
                 parsed_value_set(4) = ReadIniFile(sImportsFile, "DataHeader", "Version", "")
                 parsed_value_set(5) = ReadIniFile(sImportsFile, "DataHeader", "MediumASC", "")
@@ -122,8 +122,8 @@ Partial Public Class frmScanner
             Else    '   Bad Imports/Exports file
                 Beep()
                 ' An empty name means the Application/Name key was missing.
-                If applicationName.Length <> 0 Then
-                    MsgBox("Import From File Error !" & vbNewLine & vbNewLine & "Unknown Application Name : " & applicationName, MsgBoxStyle.Critical)
+                If sIniValue.Length <> 0 Then
+                    MsgBox("Import From File Error !" & vbNewLine & vbNewLine & "Unknown Application Name : " & sIniValue, MsgBoxStyle.Critical)
                 Else
                     MsgBox("Import From File Error !" & vbNewLine & vbNewLine & "Invalid File", MsgBoxStyle.Critical)
                 End If
@@ -148,15 +148,15 @@ Partial Public Class frmScanner
                         valueCount = 0
                         For i = 1 To nbTelegrams
                             If IsNGMacrosCounter Then
-                                applicationName = ReadIniFile(sImportsFile, "Telegram" & i, "Bytes", "")
+                                sIniValue = ReadIniFile(sImportsFile, "Telegram" & i, "Bytes", "")
                             Else
-                                applicationName = ReadIniFile(sImportsFile, "Scan_" & EntryImp.Key & "Tel_" & i, "Bytes", "")
+                                sIniValue = ReadIniFile(sImportsFile, "Scan_" & EntryImp.Key & "Tel_" & i, "Bytes", "")
                                 ' NG-MScan exports separate the bytes with spaces, which are
                                 ' removed before hex interpretation.
-                                applicationName = applicationName.Replace(" ", "")
+                                sIniValue = sIniValue.Replace(" ", "")
                             End If
 
-                            mBusCTRL.APPInterpretTelegramHex(applicationName)
+                            mBusCTRL.APPInterpretTelegramHex(sIniValue)
                             ' Only long frames produce value records. Other frame types add
                             ' nothing and do not advance devInd.
                             If mBusCTRL.APPReceiveTest = FrameTypes.Long Then
@@ -219,7 +219,7 @@ Partial Public Class frmScanner
             If ExportToCSV(sfName) Then tssScannerStatus.Text = "Data exported to csv file"
 
         Catch ex As Exception
-            MessageBox.Show("Failed to export data to CSV file: " & Chr(13) & Chr(10) & ex.Message, DisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Failed to export data to CSV file: " & vbCrLf & ex.Message, DisplayName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             newLogEvent(LogTypes.EROR, "ToCSVFileToolStripMenuItem_Click error: " & ex.Message, "")
         End Try
     End Sub
@@ -246,7 +246,6 @@ Partial Public Class frmScanner
         Dim sDeviceDetails As String
         Dim fDevDetails As frmShowValueDetails
         Dim iSelItem As Integer
-        Dim iDeviceInd As Integer
         Dim selRec As MBusRecord = Nothing
 
         Try
@@ -284,7 +283,6 @@ Partial Public Class frmScanner
                     ' The +1 maps the grid's bound index onto Records, which this form indexes
                     ' from 1.
                     selRec = Records(iSelItem + 1)
-                    iDeviceInd = selRec.DeviceIndex
                 End If
 
                 fDevDetails = New frmShowValueDetails
@@ -390,7 +388,7 @@ Partial Public Class frmScanner
         Dim iSelItem As Integer
         Dim iDeviceInd As Integer
         Dim iTelegInd As Integer
-        Dim iTelegInd2 As Integer
+        Dim iRecordInd As Integer
 
         vdgvTelegrams.RowsHierarchy.ClearSelection()
         ' Selecting the edited row first makes SelectedItems(0) the row whose checkbox changed.
@@ -408,17 +406,17 @@ Partial Public Class frmScanner
                     Rec = Records(1)
                     iDeviceInd = vdgvTelegrams.RowsHierarchy.SelectedItems(0).ItemIndex
                     iTelegInd = 0
-                    iTelegInd2 = 1
+                    iRecordInd = 1
                     For Each tel As MBusRecord In Records
                         Rec = tel
                         If Rec.Bytes.Length <> 0 Then
                             If iDeviceInd = iTelegInd Then
-                                Rec = Records(iTelegInd2)
+                                Rec = Records(iRecordInd)
                                 Exit For
                             End If
                             iTelegInd += 1
                         End If
-                        iTelegInd2 += 1
+                        iRecordInd += 1
                     Next
                 Else
                     Rec = Records(iSelItem + 1)
@@ -448,7 +446,7 @@ Partial Public Class frmScanner
     ''' CheckedChanged fires for both the button losing and the one gaining the check. Both read the
     ''' same Checked state, so both calls give the same result.
     ''' </summary>
-    Private Sub rbtSnd254_CheckedChanged_1(sender As Object, e As EventArgs) Handles rbtSnd254.CheckedChanged, rbtSnd255.CheckedChanged, rbtSndPriAdd.CheckedChanged, rbtSndSecAdd.CheckedChanged
+    Private Sub rbtSndAddr_CheckedChanged(sender As Object, e As EventArgs) Handles rbtSnd254.CheckedChanged, rbtSnd255.CheckedChanged, rbtSndPriAdd.CheckedChanged, rbtSndSecAdd.CheckedChanged
         Try
             If rbtSnd254.Checked Then
                 txbSndPriAdd.Enabled = False

@@ -1,6 +1,5 @@
 Imports System.Threading
 Imports VIBlend.WinForms.DataGridView
-Imports TLS_TCP_Connector
 
 Partial Public Class frmScanner
     Inherits System.Windows.Forms.Form
@@ -56,7 +55,7 @@ Partial Public Class frmScanner
             ' Type is 1 for a viewer and 0 for a scanner; any other WinType leaves Type unchanged
             ' and skips both sets of UI settings.
             If Scanner.WinType = modDeclaration.WindowType.Viewer Then
-                Type = 1
+                Type = modDeclaration.WindowType.Viewer
 
                 If (Scanner.ImportTelegram.Length <> 0) Then
                     Me.Text = "M-Bus Telegram Viewer"
@@ -77,7 +76,7 @@ Partial Public Class frmScanner
                 ImportToolStripMenuItem.Visible = True
 
             ElseIf Scanner.WinType = modDeclaration.WindowType.Scanner Then
-                Type = 0
+                Type = modDeclaration.WindowType.Scanner
                 'Set Window Text and TabPage Text
 
                 If Scanner.ConnectionType = modDeclaration.ConnectionType.COM Then
@@ -153,8 +152,8 @@ Partial Public Class frmScanner
 
             vdgvTelegrams.Clear()
 
-            DirectCast(vdgvTelegrams.RowsHierarchy, Hierarchy).AllowDragDrop = False
-            DirectCast(vdgvTelegrams.ColumnsHierarchy, Hierarchy).AllowDragDrop = False
+            vdgvTelegrams.RowsHierarchy.AllowDragDrop = False
+            vdgvTelegrams.ColumnsHierarchy.AllowDragDrop = False
 
             vdgvTelegrams.EnableToolTips = True
 
@@ -179,7 +178,7 @@ Partial Public Class frmScanner
             vdgvTelegrams.DataSource = Records
             vdgvTelegrams.DataBind()
             ' Column headers are fixed only after DataBind has built them.
-            DirectCast(vdgvTelegrams.ColumnsHierarchy, Hierarchy).Fixed = True
+            vdgvTelegrams.ColumnsHierarchy.Fixed = True
         Catch ex As Exception
             MsgBox("loadTelegramsGrid Function Error : " & ex.Message)
         End Try

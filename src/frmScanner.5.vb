@@ -249,7 +249,7 @@ Partial Public Class frmScanner
         Catch ex As Exception
             ' On any failure refreshDataGrid is skipped, while records added before it stay in
             ' Records.
-            MsgBox("loadScanFile Error : " & Chr(13) & Chr(10) & ex.Message)
+            MsgBox("loadScanFile Error : " & vbCrLf & ex.Message)
         End Try
 
     End Sub
@@ -579,7 +579,7 @@ Partial Public Class frmScanner
         End Try
     End Sub
 
-    Private Sub lblActvated_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lblGatewayStatus.Click
+    Private Sub lblGatewayStatus_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lblGatewayStatus.Click
         ' Jumps to the last telegram tab.
         tbcTelegrams.SelectedIndex = tbcTelegrams.TabCount - 1
     End Sub
@@ -600,7 +600,7 @@ Partial Public Class frmScanner
             If Not setPG5Port() Then
                 Beep()
                 ' setPG5Port reports failure by returning False, with the reason in PCD.ErrMsg.
-                MsgBox("PCD Gateway Aborted !" & Chr(13) & Chr(10) & PCD.ErrMsg)
+                MsgBox("PCD Gateway Aborted !" & vbCrLf & PCD.ErrMsg)
             End If
         End If
 
@@ -612,7 +612,7 @@ Partial Public Class frmScanner
 
     Private Sub btnScan_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnScan.Click
         If Scanner.DLMSRequests Then
-            MsgBox("Scanning the network using DLMS requests is not supported by NG-MScan." & Chr(13) & Chr(10) & "Please use the tab 'Read Device' for reading a DLMS device.", MsgBoxStyle.Critical)
+            MsgBox("Scanning the network using DLMS requests is not supported by NG-MScan." & vbCrLf & "Please use the tab 'Read Device' for reading a DLMS device.", MsgBoxStyle.Critical)
             Return
 
         End If

@@ -1,7 +1,6 @@
 Imports VIBlend.WinForms.DataGridView
 Imports VIBlend.WinForms.Controls
 Imports NG_MScan.modDeclaration
-Imports NG_MScan.modConstant
 
 
 Partial Public Class frmScanner
@@ -11,9 +10,7 @@ Partial Public Class frmScanner
 #Region "RAC"
 
     Private Sub makeMBusScan()
-        Dim X As Integer
-
-        Dim mybuffer As String
+        Dim idMask As String
         Dim serialBuffer As String
         Dim MBusAddress As Integer
 
@@ -157,12 +154,10 @@ Partial Public Class frmScanner
                     pgbScan.MarqueeAnimationSpeed = 10
 
 
-                    X = 0
-
-                    mybuffer = "FFFFFFFF" 'ID 
+                    idMask = "FFFFFFFF" 'ID 
                     serialBuffer = "FFFFFFFF" ' manufacturer and medium Bytes
 
-                    mBusCTRL.SCRSlaveSearchSecondarySpecial(X, mybuffer, serialBuffer, "FFFF", "FF", "03")
+                    mBusCTRL.SCRSlaveSearchSecondarySpecial(0, idMask, serialBuffer, "FFFF", "FF", "03")
 
                     While mBusCTRL.SCRStatus > 0
                         Application.DoEvents()
@@ -463,7 +458,7 @@ Partial Public Class frmScanner
     End Sub
 
     Private Function setPG5Port() As Boolean
-        Dim boolCreateLogFile As Boolean = False
+        Dim gatewayCreated As Boolean = False
 
         Try
             ' This flag is true only while the gateway channel is being opened. Finally clears it
@@ -481,7 +476,7 @@ Partial Public Class frmScanner
                 ' A single PG5Gateway is kept for the form and reused on later calls. Timeouts and
                 ' display targets are reapplied on each call.
                 pg5Gate = New PG5Gateway()
-                boolCreateLogFile = True
+                gatewayCreated = True
             End If
             setTimeoutAndRepet()
 
@@ -503,7 +498,7 @@ Partial Public Class frmScanner
                 lblGatewayStatus.Text = CStr(lblGatewayStatus.Tag)
                 ' Gateway details are written to the settings file only when the gateway object
                 ' was newly created here. Reopening an existing object does not rewrite them.
-                If boolCreateLogFile Then
+                If gatewayCreated Then
 
                     WriteIniFile(SettingsFile, scanner.GatewayName, "ChannelNum", CStr(Gateway.Channel.Number))
                     WriteIniFile(SettingsFile, scanner.GatewayName, "ChannelType", Gateway.ChannelType)

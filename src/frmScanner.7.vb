@@ -22,7 +22,7 @@ Partial Public Class frmScanner
             ' Rebinding and pumping messages lets the emptied telegram grid repaint before the
             ' blocking reads start.
             vdgvTelegrams.DataBind()
-            CType(vdgvTelegrams, Control).Refresh()
+            vdgvTelegrams.Refresh()
             Application.DoEvents()
             ' The debug file is cleared on every run, so a file set for an earlier scan is not
             ' kept when Scanner.DebugFile is now empty or Nothing.
@@ -90,7 +90,7 @@ Partial Public Class frmScanner
                 End If
                 devInd = 0
                 Records.Clear()
-                CType(vdgvTelegrams, Control).Refresh()
+                vdgvTelegrams.Refresh()
                 Application.DoEvents()
                 Scanner.ScanAdd = CStr(address)
                 If readMBUsDevice(address) Then
@@ -155,7 +155,7 @@ Partial Public Class frmScanner
                 End If
                 devInd = 0
                 Records.Clear()
-                CType(vdgvTelegrams, Control).Refresh()
+                vdgvTelegrams.Refresh()
                 Application.DoEvents()
                 ' ScanAdd records what was scanned: "5,9" for a range, the address for a single
                 ' read, and empty for the device list.
@@ -212,7 +212,7 @@ Partial Public Class frmScanner
                 End If
                 devInd = 0
                 Records.Clear()
-                CType(vdgvTelegrams, Control).Refresh()
+                vdgvTelegrams.Refresh()
                 Application.DoEvents()
                 Scanner.ScanAdd = ""
                 For Each row As Object In dgwDevices.Rows
@@ -271,7 +271,7 @@ Partial Public Class frmScanner
             devInd = 0
             Records.Clear()
             vdgvTelegrams.DataBind()
-            CType(vdgvTelegrams, Control).Refresh()
+            vdgvTelegrams.Refresh()
             Application.DoEvents()
             ' List mode is refused before any port is touched.
             If rbtAddrScanList.Checked Then
@@ -325,7 +325,7 @@ Partial Public Class frmScanner
             Me.Refresh()
             devInd = 0
             Records.Clear()
-            CType(vdgvTelegrams, Control).Refresh()
+            vdgvTelegrams.Refresh()
             Application.DoEvents()
             Scanner.ScanAdd = dlmsAddress
         Catch ex As Exception
@@ -349,7 +349,6 @@ Partial Public Class frmScanner
         Const MaxTelegrams As Integer = 60
         Dim interval As Integer
         Dim waitCount As Integer
-        Dim errCount As Integer
         Dim telCount As Integer
         Dim errCode As Integer
         Dim sendTime As DateTime
@@ -362,7 +361,6 @@ Partial Public Class frmScanner
                 ' getCOMErrorText turns into status text.
                 If mBusCTRL.APPIsComOpen = 0 Then
                     lblMoreData.Text = ""
-                    errCount = 0
                     If ckbSendNKE.Checked Then
                         sendTime = Now
                         lblMoreData.Text = "Reset counter"
@@ -507,7 +505,6 @@ Partial Public Class frmScanner
                 End If
                 If pg5Gate.OpenPG5() Then
                     lblMoreData.Text = ""
-                    errCount = 0
                     If ckbSendNKE.Checked Then
                         sendTime = Now
                         lblMoreData.Text = "Reset counter"

@@ -192,7 +192,7 @@ Partial Public Class frmScanner
             Dim deviceCount As Integer = 0
 
             deviceCount = 0
-            For Each row In CType(dgwDevices.Rows, DataGridViewRowCollection)
+            For Each row In dgwDevices.Rows
                 isChecked = Convert.ToBoolean(row.cells(0).value)
                 If isChecked Then
                     deviceCount = deviceCount + 1
@@ -399,7 +399,7 @@ Partial Public Class frmScanner
             Dim Line As String
             Dim deviceCount As Integer = 0
             Dim item As String
-            For Each row In CType(dgwDevices.Rows, DataGridViewRowCollection)
+            For Each row In dgwDevices.Rows
                 deviceCount = deviceCount + 1
                 item = Convert.ToInt32(row.cells(0).value) & "," &
                     row.cells(1).value.ToString & "," &

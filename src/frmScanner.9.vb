@@ -227,13 +227,13 @@ Partial Public Class frmScanner
         Dim iCField As Integer
         Dim iAppData As Integer
         Dim sUserData As String = ""
-        Dim bPriAdd As Boolean
+        Dim bSecAdd As Boolean
 
-        Dim bDataOK As Boolean
+        Dim bWaitResp As Boolean
         Dim oType As FrameTypes = FrameTypes.Unknown
 
         Dim sAdd As String
-        Dim n2 As Long
+        Dim lSecAdd As Long
 
         Try
 
@@ -247,20 +247,20 @@ Partial Public Class frmScanner
             btnSndData.Enabled = False
             lblResponse.Text = ""
 
-            bPriAdd = False
+            bSecAdd = False
 
             If rbtSnd254.Checked Then
                 iAdd = 254
-                bDataOK = True
+                bWaitResp = True
 
             ElseIf rbtSnd255.Checked Then
                 iAdd = 255
-                ' 255 is the broadcast address. bDataOK False means no reply is awaited, and the
+                ' 255 is the broadcast address. bWaitResp False means no reply is awaited, and the
                 ' grid gets a note instead of a response.
-                bDataOK = False
+                bWaitResp = False
 
             ElseIf rbtSndPriAdd.Checked Then
-                bDataOK = True
+                bWaitResp = True
                 iAdd = -1
 
                 ' A non-zero Length counts as True. Without a valid number, iAdd keeps -1 and is
@@ -286,33 +286,33 @@ Partial Public Class frmScanner
                 End If
 
             Else
-                bDataOK = True
-                n2 = -1
-                ' bPriAdd is set only on this secondary-address path. It makes the sends below go
+                bWaitResp = True
+                lSecAdd = -1
+                ' bSecAdd is set only on this secondary-address path. It makes the sends below go
                 ' through a Select frame and then address 253, the M-Bus address of the currently
                 ' selected slave.
-                bPriAdd = True
+                bSecAdd = True
 
                 If txbSndSecAdd.Text.Length Then
                     ' Erase space because user inserted e.g. 80 40 39 10 
                     sAdd = txbSndSecAdd.Text.Trim.Replace(" ", "")
 
                     If IsNumeric(sAdd) Then
-                        n2 = Val(sAdd)
+                        lSecAdd = Val(sAdd)
                     End If
                 End If
 
                 ' The range is eight decimal digits, matching the PadLeft(8) in the Select frame.
                 ' 99999999 also fits in the Integer add parameter it is later passed as.
-                If n2 < 0 Or n2 > 99999999 Then
+                If lSecAdd < 0 Or lSecAdd > 99999999 Then
                     MsgBox("Invalid secondary M-Bus Address ! (0..99'999'999)", MsgBoxStyle.Exclamation)
                     Exit Try
                 End If
 
             End If
 
-            If bPriAdd Then
-                newLogEvent(LogTypes.INFO, "Send data to device started by user: Secundary Address " & n2 & " (task " & cmbSndFunction.SelectedIndex & ")", "")
+            If bSecAdd Then
+                newLogEvent(LogTypes.INFO, "Send data to device started by user: Secundary Address " & lSecAdd & " (task " & cmbSndFunction.SelectedIndex & ")", "")
             Else
                 newLogEvent(LogTypes.INFO, "Send data to device started by user: Primary Address " & iAdd & " (task " & cmbSndFunction.SelectedIndex & ")", "")
             End If
@@ -424,42 +424,42 @@ Partial Public Class frmScanner
 
                         ' NKE on the secondary path goes straight to 253, with no Select sent
                         ' first, unlike the other frame types.
-                        If bPriAdd Then
-                            sendFrameDLL(oType, 0, 253, 0, "", bDataOK)
+                        If bSecAdd Then
+                            sendFrameDLL(oType, 0, 253, 0, "", bWaitResp)
                         Else
-                            sendFrameDLL(oType, 0, iAdd, 0, "", bDataOK)
+                            sendFrameDLL(oType, 0, iAdd, 0, "", bWaitResp)
                         End If
 
                     Case FrameTypes.Ctrl
 
-                        If bPriAdd Then
+                        If bSecAdd Then
                             ' The second frame is sent only after the Select has been
                             ' acknowledged.
-                            If sendFrameDLL(FrameTypes.Select, 0, n2, 0, "", True) Then
-                                sendFrameDLL(oType, iCField, 253, iCiField, "", bDataOK)
+                            If sendFrameDLL(FrameTypes.Select, 0, lSecAdd, 0, "", True) Then
+                                sendFrameDLL(oType, iCField, 253, iCiField, "", bWaitResp)
                             End If
                         Else
-                            sendFrameDLL(oType, iCField, iAdd, iCiField, "", bDataOK)
+                            sendFrameDLL(oType, iCField, iAdd, iCiField, "", bWaitResp)
                         End If
 
                     Case FrameTypes.Long
 
-                        If bPriAdd Then
-                            If sendFrameDLL(FrameTypes.Select, 0, n2, 0, "", True) Then
-                                sendFrameDLL(oType, iCField, 253, iCiField, sUserData, bDataOK)
+                        If bSecAdd Then
+                            If sendFrameDLL(FrameTypes.Select, 0, lSecAdd, 0, "", True) Then
+                                sendFrameDLL(oType, iCField, 253, iCiField, sUserData, bWaitResp)
                             End If
                         Else
-                            sendFrameDLL(oType, iCField, iAdd, iCiField, sUserData, bDataOK)
+                            sendFrameDLL(oType, iCField, iAdd, iCiField, sUserData, bWaitResp)
                         End If
 
                     Case FrameTypes.REQ_UD2
 
-                        If bPriAdd Then
-                            If sendFrameDLL(FrameTypes.Select, 0, n2, 0, "", True) Then
-                                sendFrameDLL(oType, 0, 253, 0, "", bDataOK)
+                        If bSecAdd Then
+                            If sendFrameDLL(FrameTypes.Select, 0, lSecAdd, 0, "", True) Then
+                                sendFrameDLL(oType, 0, 253, 0, "", bWaitResp)
                             End If
                         Else
-                            sendFrameDLL(oType, 0, iAdd, 0, "", bDataOK)
+                            sendFrameDLL(oType, 0, iAdd, 0, "", bWaitResp)
                         End If
 
                     Case Else
@@ -480,40 +480,40 @@ Partial Public Class frmScanner
                 Select Case oType
                     Case FrameTypes.NKE
 
-                        If bPriAdd Then
-                            sendFramePG5(oType, 0, 253, 0, "", bDataOK)
+                        If bSecAdd Then
+                            sendFramePG5(oType, 0, 253, 0, "", bWaitResp)
                         Else
-                            sendFramePG5(oType, 0, iAdd, 0, "", bDataOK)
+                            sendFramePG5(oType, 0, iAdd, 0, "", bWaitResp)
                         End If
 
                     Case FrameTypes.Ctrl
 
-                        If bPriAdd Then
-                            If sendFramePG5(FrameTypes.Select, 0, n2, 0, "", True) Then
-                                sendFramePG5(oType, iCField, 253, iCiField, "", bDataOK)
+                        If bSecAdd Then
+                            If sendFramePG5(FrameTypes.Select, 0, lSecAdd, 0, "", True) Then
+                                sendFramePG5(oType, iCField, 253, iCiField, "", bWaitResp)
                             End If
                         Else
-                            sendFramePG5(oType, iCField, iAdd, iCiField, "", bDataOK)
+                            sendFramePG5(oType, iCField, iAdd, iCiField, "", bWaitResp)
                         End If
 
                     Case FrameTypes.Long
 
-                        If bPriAdd Then
-                            If sendFramePG5(FrameTypes.Select, 0, n2, 0, "", True) Then
-                                sendFramePG5(oType, iCField, 253, iCiField, sUserData, bDataOK)
+                        If bSecAdd Then
+                            If sendFramePG5(FrameTypes.Select, 0, lSecAdd, 0, "", True) Then
+                                sendFramePG5(oType, iCField, 253, iCiField, sUserData, bWaitResp)
                             End If
                         Else
-                            sendFramePG5(oType, iCField, iAdd, iCiField, sUserData, bDataOK)
+                            sendFramePG5(oType, iCField, iAdd, iCiField, sUserData, bWaitResp)
                         End If
 
                     Case FrameTypes.REQ_UD2
 
-                        If bPriAdd Then
-                            If sendFramePG5(FrameTypes.Select, 0, n2, 0, "", True) Then
-                                sendFramePG5(oType, 0, 253, 0, "", bDataOK)
+                        If bSecAdd Then
+                            If sendFramePG5(FrameTypes.Select, 0, lSecAdd, 0, "", True) Then
+                                sendFramePG5(oType, 0, 253, 0, "", bWaitResp)
                             End If
                         Else
-                            sendFramePG5(oType, 0, iAdd, 0, "", bDataOK)
+                            sendFramePG5(oType, 0, iAdd, 0, "", bWaitResp)
                         End If
 
                     Case Else
@@ -522,8 +522,8 @@ Partial Public Class frmScanner
                 End Select
             End If
 
-            ' bDataOK is False only for the broadcast address 255.
-            If Not bDataOK Then
+            ' bWaitResp is False only for the broadcast address 255.
+            If Not bWaitResp Then
                 lblResponse.Text = "Brodcast telegram"
                 lblResponse.ForeColor = Color.Gray
                 addTelegram(Now, MessageType.Empty, "Send as brodcast (Add 255)")

@@ -92,7 +92,7 @@ Public Class frmSimulator
                 Next iTel
             Next iScans
         Catch ex As Exception
-            MsgBox("loadSimulatorFile Error : " & Chr(13) & Chr(10) & ex.Message)
+            MsgBox("loadSimulatorFile Error : " & vbCrLf & ex.Message)
         End Try
     End Sub
 
