@@ -164,10 +164,10 @@ Public Class PG5Gateway
                 Select Case PG5Connector.MBus_GetHandshake      'Check if terminated state
                     ' The link is dropped on these codes and also when handshake 8 is refused, so
                     ' the next OpenPG5 has to reconnect.
-                    Case 100, 199                       'PG5 not connected
+                    Case PCD_HandshakeDriver.Free, PCD_HandshakeDriver.FatalError 'PG5 not connected
                         PG5Connector.PCD_DISCONNECT_SCOM()
                     Case Else
-                        If PG5Connector.MBus_SetHandshake(8) Then   'Reinit handshake to test gateway state
+                        If PG5Connector.MBus_SetHandshake(PCD_HandshakeClient.KeepAlive) Then   'Reinit handshake to test gateway state
                             Return True
                         Else
                             PG5Connector.PCD_DISCONNECT_SCOM()
@@ -188,7 +188,6 @@ Public Class PG5Gateway
     End Function
     Friend Function SND_NKE(ByVal MBusAdd As Integer, Optional ByVal Response As Boolean = True) As Boolean
         'DOCU Function to set new Comm Fcb in M-bus device
-        Dim iBCC As Integer
         Try
             _Busy = True
             resetTelegram()                             'Reset telegram object
@@ -221,7 +220,6 @@ Public Class PG5Gateway
     End Function
     Friend Function sendREQUD2(ByVal MBusAdd As Integer, ByVal FCB As Boolean, ByVal displayErr As Boolean) As Boolean
         'DOCU Function to request data from M-bus device by requesting class 2 data
-        Dim errCode As Integer
         Try
             _Busy = True
             resetTelegram()                             'Reset telegram object
@@ -258,7 +256,6 @@ Public Class PG5Gateway
         End Try
     End Function
     Friend Function SendREQUD1(ByVal MBusAdd As Integer) As Boolean
-        Dim errCode As Integer
         'DOCU Function to create a M-bus UD-REQ (result contains useless data but it should confirm
         '   the availability of the M-bus/F-module and correct performance of the F7xx module)
         Try
@@ -290,11 +287,8 @@ Public Class PG5Gateway
     End Function
     Friend Function sendLongFrame(ByVal CField As Integer, ByVal MBusAdd As Integer, ByVal CiField As Integer, _
                            Optional ByVal Data As String = "") As Boolean
-        '   Definition of C Field
-        Const c0 As Integer = &H40
         Dim L As Integer                                'Calc data array position (start after L2)
         Dim Lfld As Integer                             'Content of L-Fields
-        Dim index As Integer                            'Pointer to fill the data array
         Dim hexbuffer As String
         Dim hexcode As Integer                          'Keep the individual byte as number
         Try
@@ -340,7 +334,6 @@ Public Class PG5Gateway
             If Tel.Frame = MBusFrame.Long Then
                 'Start assigning data values
                 Dim x As Integer
-                Dim y As Integer
                 L = 0
                 ' Fills indices 7 to Length-3, which is exactly Data.Length \ 2 bytes. A non-hex
                 ' pair makes Convert.ToByte throw, and the function then returns False.
@@ -369,13 +362,6 @@ Public Class PG5Gateway
     End Function
     Friend Function sendSelect(ByVal sDeviceID As String, ByVal sManufacturer As String, _
                                ByVal sGeneration As String, ByVal sMedium As String) As Boolean
-        '   Definition of C Field
-        Const c0 As Integer = &H40
-        Dim L As Integer                                'Calc data array position (start after L2)
-        Dim Lfld As Integer                             'Content of L-Fields
-        Dim index As Integer                            'Pointer to fill the data array
-        Dim hexbuffer As String
-        Dim hexcode As Integer                          'Keep the individual byte as number
         Dim sPayload As String
 
         Try
@@ -428,15 +414,13 @@ Public Class PG5Gateway
         Dim hResult As Boolean
         Dim RespCode As Integer
         Dim ctr As Integer
-        Dim TelBlocked As Boolean
         Dim rep As Integer
-        Dim TimeoutErr As Boolean
+        Dim F27LimitShown As Boolean
         Dim FinishedSession As Boolean
-        Dim DelayThread As Integer = 0
         Try
             _Busy = True
 
-            TimeoutErr = False                  'No timeout triggered yet
+            F27LimitShown = False               'Limit message not shown yet
             ' The loop runs _repetitions + 1 times, so Repetitions = 2 allows up to 3 attempts. A
             ' negative value is corrected to 0 for later calls as well.
             If _repetitions < 0 Then _repetitions = 0
@@ -456,12 +440,10 @@ Public Class PG5Gateway
                             End If
                         Else
                             'Should be dispplayed
-                            If Not TimeoutErr Then
+                            If Not F27LimitShown Then
                                 DisplayData(MessageType.Normal, _
                                     "The F27x module address limitation has been reached...")
-                                ' TimeoutErr is only used here as a shown-once flag. Its name has
-                                ' nothing to do with the gateway timeout below.
-                                TimeoutErr = True                       'Display only once per sequence
+                                F27LimitShown = True                       'Display only once per sequence
                             End If
                         End If
                     End If
@@ -506,24 +488,24 @@ Public Class PG5Gateway
                 ' after the wait, not the one that ended the loop.
                 RespCode = CInt(PG5Connector.MBus_GetHandshake)                     'Wait until done
                 Select Case RespCode
-                    Case 112                                    'M-bus driver timeout occurred
+                    Case PCD_HandshakeDriver.EndNoResponse                 'M-bus driver timeout occurred
                         Tel.ErrorTxt = "Terminated without response !"
                         _RxBufferStr = Tel.ErrorTxt
                         hResult = False
                         FinishedSession = True
-                    Case 114                                    'Response frame not completed in requested time */
+                    Case PCD_HandshakeDriver.EndHeader                     'Response frame not completed in requested time */
                         hResult = PG5Connector.MBus_GetResponse(Tel, False)      'Get e response
                         FinishedSession = True
-                    Case 115                                    'Success frame with ready updated telegram */
+                    Case PCD_HandshakeDriver.EndNoHeader                   'Success frame with ready updated telegram */
                         hResult = PG5Connector.MBus_GetResponse(Tel, True)       'Get e response
                         FinishedSession = True
-                    Case 110                                    'Any previous error during execution */
+                    Case PCD_HandshakeDriver.EndError                      'Any previous error during execution */
                         hResult = PG5Connector.MBus_GetErrorCode(Tel)    'Get message on error code
                         ' Code 110 is the only case that leaves FinishedSession False, so it is
                         ' the only result that triggers another attempt. After the last attempt,
                         ' hResult from MBus_GetErrorCode is returned.
                         FinishedSession = False
-                    Case 199                                    'PCD internal error 0, re-initialize driver or PG5 */
+                    Case PCD_HandshakeDriver.FatalError                    'PCD internal error 0, re-initialize driver or PG5 */
                         hResult = PG5Connector.MBus_GetErrorCode(Tel)    'Get message on error code
                         FinishedSession = True
                     Case Else
@@ -543,7 +525,7 @@ Public Class PG5Gateway
                 If FinishedSession Then
                     ' The handshake is set to 1 only when a session ended. A loop that runs out
                     ' after repeated 110 codes leaves it as the driver set it.
-                    PG5Connector.MBus_SetHandshake(1)
+                    PG5Connector.MBus_SetHandshake(PCD_HandshakeClient.Request)
                     Exit For                                'Successful completion of one session with or without response.
                 End If
             Next
@@ -745,7 +727,7 @@ Public Class PG5Gateway
             ' The port is disconnected whether or not handshake 0 is accepted; only the status
             ' text differs.
             If PCD.Connected Then               'If a port has been opened
-                If PG5Connector.MBus_SetHandshake(0) Then       'Paging handshake exists when set to zero
+                If PG5Connector.MBus_SetHandshake(PCD_HandshakeClient.Ended) Then       'Paging handshake exists when set to zero
                     _msg = "PG5 closed at " & CStr(Date.Now)            'Real message on PG5 closing
                     _type = MessageType.Normal
                 Else

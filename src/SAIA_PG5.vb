@@ -371,7 +371,6 @@ Public Class SAIA_PG5
         Dim PG5Projectdir As String
         Dim PG5ProjectName As String
         Dim PG5ProjectFile As String
-        Dim IP As String
         Try
             Call PCDSemaphore.WaitOne()
             iniFile = ""
@@ -925,11 +924,8 @@ Public Class SAIA_PG5
     ''' read only when readBooterVers is True.
     ''' </summary>
     Friend Function PCD_READFWVERSION_SCOM(ByRef sFW As String, ByRef sInfosTxt As String, ByVal NTSystem As Integer, Optional ByRef BooterVers As Integer = 0, Optional ByRef readBooterVers As Boolean = False) As Boolean
-        Dim ldTemp As String
         Dim lBytes As RegisterToBytes
-        Dim ilt As Integer
         Dim VersionStruct As PCD_sFW
-        Dim lsTemp As String = ""
         Dim ldRet As Boolean = False
         PCD_READFWVERSION_SCOM = False
         Try
@@ -953,9 +949,8 @@ Public Class SAIA_PG5
             Else
                 If readBooterVers Then ' read bootloader version
                     ReDim PCDRegister(1)
-                    ilt = PCD_NOTIMEOUT
                     ' This reads one register of type 82 at address PCD_NOTIMEOUT, which is 67.
-                    Ret_Long = PcdRdRTC(NewConnection, 82, ilt, 1, PCDRegister(0))
+                    Ret_Long = PcdRdRTC(NewConnection, 82, PCD_NOTIMEOUT, 1, PCDRegister(0))
                     If Ret_Long = 0 Then
                         ' Char0 receives the top byte. A register with the top bit set gives a
                         ' negative quotient, which does not fit a Byte and ends in the catch path.
@@ -970,8 +965,7 @@ Public Class SAIA_PG5
                             lBytes.Char1 >= PCD_BADPWRD And lBytes.Char1 < 58 And
                             lBytes.Char2 >= PCD_BADPWRD And lBytes.Char2 < 58 And
                             lBytes.Char3 >= PCD_BADPWRD And lBytes.Char3 < 58 Then
-                            ldTemp = Chr(lBytes.Char0) & Chr(lBytes.Char1) & Chr(lBytes.Char2) & Chr(lBytes.Char3)
-                            BooterVers = ldTemp
+                            BooterVers = Chr(lBytes.Char0) & Chr(lBytes.Char1) & Chr(lBytes.Char2) & Chr(lBytes.Char3)
                         Else
                             BooterVers = 0
                         End If
@@ -1202,17 +1196,17 @@ Public Class SAIA_PG5
     ''' ChannelReady.
     ''' </summary>
     Friend Function MBus_TestDB() As Boolean
-        Dim RetVal, channelType, HandShake As Integer
+        Dim channelType, channelNumber As Integer
         Dim PCDStatus As Integer
-        Dim lastCrTime As String = ""
+        Dim sOnboardText As String = ""
         Try
             ReDim PCDRegister(4)
             Ret_Long = PcdRdDBItem(NewConnection, Gateway.Channel.DBAddress, 0, 5, PCDRegister(0))
             If Ret_Long = 0 Then
                 If PCDRegister(0) = &H4D425553 Then 'MBUS
                     Gateway.BufferVers = PCDRegister(1)
-                    If Gateway.BufferVers < 2 Then
-                        PCD.ErrMsg = "Invalid DB Version " & Gateway.BufferVers & " < min. DB vers " & 2
+                    If Gateway.BufferVers < minDBVers Then
+                        PCD.ErrMsg = "Invalid DB Version " & Gateway.BufferVers & " < min. DB vers " & minDBVers
                         newLogEvent(LogTypes.COMM, PCD.ErrMsg, "")
                         Exit Function
                     End If
@@ -1257,8 +1251,8 @@ Public Class SAIA_PG5
                         Case Else
                             Gateway.ChannelType = "Unknown " & channelType
                     End Select
-                    HandShake = CInt(Ret_Long \ &H10000)
-                    If HandShake <> Gateway.Channel.Number Then Gateway.Channel.Number = HandShake
+                    channelNumber = CInt(Ret_Long \ &H10000)
+                    If channelNumber <> Gateway.Channel.Number Then Gateway.Channel.Number = channelNumber
                     Dim sInfosvalue As PCD_ONBOARDINFO
                     sInfosvalue = Nothing
                     ' A failed onboard info read is not fatal here. Firmware and Hardware just
@@ -1267,10 +1261,10 @@ Public Class SAIA_PG5
                     If Ret_Long > 0 Then
                         COM_ERROR_HANDLER(Ret_Long)
                     Else
-                        lastCrTime = System.Text.Encoding.UTF7.GetString(sInfosvalue.szFWVersion)
-                        Gateway.Firmware = lastCrTime.Replace(vbNullChar, " ").Trim
-                        lastCrTime = System.Text.Encoding.UTF7.GetString(sInfosvalue.szSystemName)
-                        Gateway.Hardware = lastCrTime.Replace(vbNullChar, " ").Trim
+                        sOnboardText = System.Text.Encoding.UTF7.GetString(sInfosvalue.szFWVersion)
+                        Gateway.Firmware = sOnboardText.Replace(vbNullChar, " ").Trim
+                        sOnboardText = System.Text.Encoding.UTF7.GetString(sInfosvalue.szSystemName)
+                        Gateway.Hardware = sOnboardText.Replace(vbNullChar, " ").Trim
                     End If
                     Ret_Long = PcdRdStatus(NewConnection, 0, PCDStatus)
                     If Ret_Long = 0 Then
@@ -1295,11 +1289,11 @@ Public Class SAIA_PG5
                 COM_ERROR_HANDLER(Ret_Long)
             End If
             Gateway.ChannelReady = False
-            MBus_TestDB = 0
+            MBus_TestDB = False
 
         Catch ex As Exception
             PCD.ErrMsg = "MBus_TestDB Error : " & Err.Description
-            MBus_TestDB = 0
+            MBus_TestDB = False
         End Try
     End Function
 
@@ -1312,15 +1306,15 @@ Public Class SAIA_PG5
         Try
             HandShake = MBus_GetHandshake()
             Select Case HandShake
-                Case 101
+                Case PCD_HandshakeDriver.Ready
                     Gateway.ChannelReady = True
-                Case 100
+                Case PCD_HandshakeDriver.Free
                     Gateway.ChannelReady = setRequestStatus()
-                Case 103
+                Case PCD_HandshakeDriver.Busy
                     ' PCD_RUNNING is 30 and is used here as a poll count: 31 polls at 100 ms,
                     ' about 3.1 s. The message reports 30 \ 10 = 3 sec.
                     Gateway.ChannelReady = CType(waitReadyStatus(PCD_RUNNING), Boolean)
-                Case &HC7
+                Case PCD_HandshakeDriver.FatalError
                     PCD.ErrMsg = "PCD Driver fatal error code !"
                     Gateway.ChannelReady = False
                 Case Else
@@ -1343,7 +1337,7 @@ Public Class SAIA_PG5
             For i = 0 To iS_10
                 Application.DoEvents()
                 Thread.Sleep(100)
-                If MBus_GetHandshake() = 101 Then Return True
+                If MBus_GetHandshake() = PCD_HandshakeDriver.Ready Then Return True
             Next
             PCD.ErrMsg = "DB Handshake is not ready after " & iS_10 \ 10 & " sec."
             Return False
@@ -1356,10 +1350,10 @@ Public Class SAIA_PG5
         Dim waitloop As Integer
         Try
             ' This writes 1 and then waits for 101, for at most 80 polls at 250 ms, which is 20 s.
-            If MBus_SetHandshake(1) = False Then Exit Function
+            If MBus_SetHandshake(PCD_HandshakeClient.Request) = False Then Exit Function
 
             waitloop = 0
-            While MBus_GetHandshake() <> 101
+            While MBus_GetHandshake() <> PCD_HandshakeDriver.Ready
                 Application.DoEvents()
                 Threading.Thread.Sleep(250)
                 waitloop = waitloop + 1
@@ -1382,9 +1376,9 @@ Public Class SAIA_PG5
             ' Otherwise it writes 9 and waits for 101 for at most 20 polls at 250 ms, which is 5
             ' s.
             If Gateway.SupportF27xReInit Then
-                If MBus_SetHandshake(9) = False Then Exit Function
+                If MBus_SetHandshake(PCD_HandshakeClient.ReInitF27x) = False Then Exit Function
                 waitloop = 0
-                While MBus_GetHandshake() <> 101
+                While MBus_GetHandshake() <> PCD_HandshakeDriver.Ready
                     Application.DoEvents()
                     Thread.Sleep(250)
                     waitloop = waitloop + 1
@@ -1448,7 +1442,6 @@ Public Class SAIA_PG5
     Friend Function MBus_Write(ByRef tel As PG5Gateway.MBusTelegram) As Boolean
         Dim preLength As Integer
         Dim Index, regIndex, ibyte, Handshake As Integer
-        Dim ltw As UInteger
         Try
             ' Length is rounded up to whole 32-bit words. For Length 7: preLength is 1, 7 > 4 so
             ' it becomes 2, and Index is 8. For Length 8: 2 words, Index 8, no padding.
@@ -1467,7 +1460,6 @@ Public Class SAIA_PG5
             PCDRegister(0) = tel.Length
             ibyte = 0
             regIndex = 1
-            ltw = Nothing
             ' Bytes are packed big-endian, so the first byte ends up in the top byte of the word.
             ' For example, bytes 10 40 01 41 become 10400141h.
             For i As Integer = 0 To Index - 1
@@ -1491,7 +1483,7 @@ Public Class SAIA_PG5
             If Ret_Long = 0 Then
                 ' The handshake is written only after the data write has succeeded. It is 3 when a
                 ' response is awaited and 2 otherwise.
-                If tel.WaitResp Then Handshake = 3 Else Handshake = 2
+                If tel.WaitResp Then Handshake = PCD_HandshakeClient.TxResponse Else Handshake = PCD_HandshakeClient.TxNoResponse
                 Ret_Long = PcdWrDBItem(NewConnection, Gateway.Channel.DBAddress, PCD_NOCPU, 1, Handshake)
                 If Ret_Long = 0 Then
                     Return True
@@ -1526,7 +1518,7 @@ Public Class SAIA_PG5
             Else
                 COM_ERROR_HANDLER(Ret_Long)
                 tel.ErrorTxt = "Test Handshake Error : " & PCD.ErrMsg
-                MBus_GetResponse = 0
+                MBus_GetResponse = False
                 Exit Function
             End If
             ' PCD_DIFF is 16, which is 10h, the short frame start byte. A short frame has the
@@ -1620,17 +1612,17 @@ Public Class SAIA_PG5
                 Else
                     COM_ERROR_HANDLER(Ret_Long)
                     tel.ErrorTxt = "PG5 Error : " & PCD.ErrMsg
-                    MBus_GetResponse = 0
+                    MBus_GetResponse = False
                     Exit Function
                 End If
-                MBus_GetResponse = 1
+                MBus_GetResponse = True
             Else  'size=0
                 tel.ErrorTxt = "No data in the response !"
-                MBus_GetResponse = 0
+                MBus_GetResponse = False
             End If
         Catch ex As Exception
             tel.ErrorTxt = "MBus_GetResponse Error : " & Err.Description
-            MBus_GetResponse = 0
+            MBus_GetResponse = False
         End Try
     End Function
 
@@ -1643,7 +1635,7 @@ Public Class SAIA_PG5
             If Ret_Long = 0 Then
                 Dim errDesc As String = "Not defined"
                 If PCDDriverErrors.ContainsKey(PCDRegister(0)) Then
-                    errDesc = PCDDriverErrors(PCDRegister(0)).ToString
+                    errDesc = PCDDriverErrors(PCDRegister(0))
                 Else
                     errDesc = "Not defined"
                 End If
@@ -1657,16 +1649,16 @@ Public Class SAIA_PG5
                         tel.F27LimitActive = True
                     End If
                 End If
-                MBus_GetErrorCode = 0
+                MBus_GetErrorCode = False
                 Exit Function
             Else
                 COM_ERROR_HANDLER(Ret_Long)
                 tel.ErrorTxt = "PG5 Error : " & PCD.ErrMsg
-                MBus_GetErrorCode = 0
+                MBus_GetErrorCode = False
             End If
         Catch ex As Exception
             tel.ErrorTxt = "MBus_GetErrorCode Error : " & Err.Description
-            MBus_GetErrorCode = 0
+            MBus_GetErrorCode = False
         End Try
     End Function
 
