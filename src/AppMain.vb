@@ -483,7 +483,7 @@ Public Class AppMain
             SettingsFile = DefSettingsFile
             '
             RecentFiles = New Dictionary(Of Integer, String)
-            For I = 1 To 10
+            For I = 1 To RECENT_FILE_NBR
                 RecentFiles.Add(I, "")
             Next
             DataFile = ""
@@ -549,10 +549,10 @@ Public Class AppMain
                 End If
             Next
 
-            Dim sPublic, sPG5Hex As String
+            Dim sPublic, sUserKeyFile As String
 
             sPublic = ""
-            sPG5Hex = ""
+            sUserKeyFile = ""
 
             ' For OS major version 5 the public folder is the parent of the common documents
             ' folder. The loop joins every path segment but the last, so "C:\A\B\Documents"
@@ -575,18 +575,18 @@ Public Class AppMain
             ' subfolder. From 23000 on the user profile is used instead. With no PG5 argument iPG5
             ' stays 0, so the first branch applies.
             If iPG5 < 21266 Then
-                sPG5Hex = IO.Path.Combine(sPublic, "Saia-Burgess\" & sPG5 & "\LocalDir\USER.KEY")
+                sUserKeyFile = IO.Path.Combine(sPublic, "Saia-Burgess\" & sPG5 & "\LocalDir\USER.KEY")
                 sPublic = IO.Path.Combine(sPublic, "Saia-Burgess\" & sPG5 & "\LocalDir\PG5Global.ini")
 
             ElseIf iPG5 < 22000 Then  ' PG5Global folder start with summer 2013 version
-                sPG5Hex = System.IO.Path.Combine(sPublic, "SBC\" & sPG5 & "\LocalDir\USER.KEY")
+                sUserKeyFile = System.IO.Path.Combine(sPublic, "SBC\" & sPG5 & "\LocalDir\USER.KEY")
                 sPublic = System.IO.Path.Combine(sPublic, "SBC\" & sPG5 & "\LocalDir\PG5Global.ini")
             ElseIf iPG5 < 23000 Then  ' PG5Global folder start with summer 2013 version
-                sPG5Hex = System.IO.Path.Combine(sPublic, "SBC\" & sPG5 & "\LocalDir\USER.KEY")
+                sUserKeyFile = System.IO.Path.Combine(sPublic, "SBC\" & sPG5 & "\LocalDir\USER.KEY")
                 sPublic = System.IO.Path.Combine(sPublic, "SBC\" & sPG5 & "\LocalDir\PG5Global.ini")
             Else
                 hDrive = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
-                sPG5Hex = System.IO.Path.Combine(hDrive, "SBC", sPG5, "LocalDir", "USER.KEY")
+                sUserKeyFile = System.IO.Path.Combine(hDrive, "SBC", sPG5, "LocalDir", "USER.KEY")
                 sPublic = System.IO.Path.Combine(hDrive, "SBC", sPG5, "LocalDir", "PG5Global.ini")
             End If
             ' PG5 settings are read only when PG5Global.ini exists. The user name is then read
@@ -594,7 +594,7 @@ Public Class AppMain
             If File.Exists(sPublic) Then
                 ' yes, so we have a PG5 installiert
                 PG5AppsDir = LogFileModule.ReadIniFile(sPublic, "Global", "AppsDir", "")
-                PG5User = LogFileModule.ReadIniFile(sPG5Hex, "User", "UserName", "")
+                PG5User = LogFileModule.ReadIniFile(sUserKeyFile, "User", "UserName", "")
             End If
         Catch ex As Exception
         End Try
@@ -690,7 +690,7 @@ Public Class AppMain
     ' Process the menu item "New Scanner" (replaced by open scanner stuff)
     '
     Private Sub OpenScannerToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
-        If ScannerNb < 1 Then
+        If ScannerNb < MaxScanner Then
             ScannerNb = 1
             ' Ceate a scanner Form
             If readScannerSettings(ScannerNb, "", True) Then
@@ -750,8 +750,7 @@ Public Class AppMain
     '
     Private Function ReadBaseSettings() As Boolean
         Try
-            Dim ReadFine As Boolean = False
-            Dim Dummy As Integer
+            Dim iFile As Integer
             Dim sTmp As String
             Dim sParts() As String
 
@@ -786,9 +785,9 @@ Public Class AppMain
 
                 ' Keys are File01 to File10. The ten slots must match setFiles, AddRecentFile and
                 ' the twenty menu items.
-                For Dummy = 1 To 10
-                    RecentFiles(Dummy) = LogFileModule.ReadIniFile(BaseSettingsFile, "RecentFiles", "File" & Dummy.ToString("D2"), "")
-                Next Dummy
+                For iFile = 1 To RECENT_FILE_NBR
+                    RecentFiles(iFile) = LogFileModule.ReadIniFile(BaseSettingsFile, "RecentFiles", "File" & iFile.ToString("D2"), "")
+                Next iFile
 
                 ReadBaseSettings = True
                 Exit Function
@@ -813,9 +812,9 @@ Public Class AppMain
                 ' this class.
                 BaseSettings.WriteLine("LastDataFile=")
                 BaseSettings.WriteLine("[RecentFiles]")
-                For Dummy = 1 To 10
-                    BaseSettings.WriteLine("File" & Dummy.ToString("D2") & "=")
-                Next Dummy
+                For iFile = 1 To RECENT_FILE_NBR
+                    BaseSettings.WriteLine("File" & iFile.ToString("D2") & "=")
+                Next iFile
                 BaseSettings.WriteLine("")
                 BaseSettings.Close()
                 ReadBaseSettings = True
@@ -861,10 +860,10 @@ Public Class AppMain
                     ' written with other casing gets a second entry.
                     AddRecentFile(sFileName)
                     ' update settings file
-                    For Dummy = 1 To 10
+                    For iFile = 1 To RECENT_FILE_NBR
                         ' The whole list is rewritten, since every slot has moved down by one.
-                        WriteIniFile(BaseSettingsFile, "RecentFiles", "File" & Dummy.ToString("D2"), RecentFiles(Dummy))
-                    Next Dummy
+                        WriteIniFile(BaseSettingsFile, "RecentFiles", "File" & iFile.ToString("D2"), RecentFiles(iFile))
+                    Next iFile
                     EnableOpenRecentMenus()
                 Else
                     ' the daafile is already in the recent list => don't add second time
@@ -881,7 +880,7 @@ Public Class AppMain
         Try
             ' Shifting from the end downward copies each entry before it is overwritten, and slot
             ' 10 is dropped. A list A to J plus K becomes K, A to I.
-            For I As Integer = 10 To 2 Step -1
+            For I As Integer = RECENT_FILE_NBR To 2 Step -1
                 RecentFiles(I) = RecentFiles.Item(I - 1)
             Next
             RecentFiles.Item(1) = sFileName
@@ -941,11 +940,11 @@ Public Class AppMain
             End If
 
             ' only one scanner for the moment
-            If ScannerNb > 1 Then ScannerNb = 1
+            If ScannerNb > MaxScanner Then ScannerNb = MaxScanner
             ' Viewers are capped at ten and simulators at one, the same limits as in
             ' openScannedFile and the New menu handlers. Values below zero are left as read.
-            If ViewerNb > 10 Then ViewerNb = 10
-            If SimulatorNb > 1 Then SimulatorNb = 1
+            If ViewerNb > MaxViewer Then ViewerNb = MaxViewer
+            If SimulatorNb > MaxSimulator Then SimulatorNb = MaxSimulator
 
             ReadSettings = ReadFine
         Catch ex As Exception
@@ -1334,12 +1333,12 @@ Public Class AppMain
             End Using
 
             ' write window state
-            Dim wDummy As String
+            Dim childName As String
             For I = 0 To MdiChildren.Length - 1
-                wDummy = MdiChildren(I).Name
-                WriteIniFile(SettingsFile, wDummy, "WindowVisible", 1)
-                If ActiveMdiChild.Name = wDummy Then
-                    WriteIniFile(SettingsFile, wDummy, "WindowActivated", 1)
+                childName = MdiChildren(I).Name
+                WriteIniFile(SettingsFile, childName, "WindowVisible", 1)
+                If ActiveMdiChild.Name = childName Then
+                    WriteIniFile(SettingsFile, childName, "WindowActivated", 1)
                 End If
             Next
 
@@ -1386,7 +1385,7 @@ Public Class AppMain
     '
     Private Sub openScannedFile(fileType As WindowType)
         ' iNB is the limit for each type: one scanner, ten viewers, one simulator.
-        Dim iNB As Integer = 1
+        Dim iNB As Integer = MaxScanner
         ' check if we can still open a new scanner with a file
         Select Case fileType
             Case WindowType.Scanner
@@ -1395,13 +1394,13 @@ Public Class AppMain
                     Return
                 End If
             Case WindowType.Viewer
-                iNB = 10
+                iNB = MaxViewer
                 If ViewerNb >= iNB Then
                     MsgBox("You cannot open a new Viewer : Max Viewer = " & iNB, vbCritical)
                     Return
                 End If
             Case WindowType.Simulator
-                iNB = 1
+                iNB = MaxSimulator
                 If SimulatorNb >= iNB Then
                     MsgBox("You cannot open a new Simulator : Max Simulator = " & iNB, vbCritical)
                     Return
@@ -1415,7 +1414,6 @@ Public Class AppMain
         End Select
 
         Try
-            Dim strFileName As String
             Dim OpenFileDialog1 As New OpenFileDialog
             OpenFileDialog1.Title = "Read M-Bus Belrarex File"
             OpenFileDialog1.FileName = "" ' initialize with empty filename
@@ -1428,8 +1426,7 @@ Public Class AppMain
             OpenFileDialog1.CheckFileExists = True
             If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.Cancel Then Return
 
-            strFileName = OpenFileDialog1.FileName
-            Call readDataFile(strFileName, fileType)
+            Call readDataFile(OpenFileDialog1.FileName, fileType)
         Catch ex As Exception
         End Try
 
@@ -1439,7 +1436,6 @@ Public Class AppMain
     '
     Private Sub readDataFile(sFileName As String, winTyp As WindowType)
         Dim sApp As String
-        Dim readWin As MBus_Scanner = New MBus_Scanner
 
         Try
             If Not File.Exists(sFileName) Then
@@ -1529,8 +1525,6 @@ Public Class AppMain
     End Sub
 
     Private Sub AppMain_ResizeEnd(sender As Object, e As EventArgs) Handles Me.ResizeEnd
-        Dim iTab As Integer
-        iTab = Me.tbcMain.SelectedIndex
     End Sub
     Private Sub IndexToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles IndexToolStripMenuItem.Click
         Try
@@ -1543,7 +1537,7 @@ Public Class AppMain
     Private Sub mnuNewScanner_Click(sender As System.Object, e As System.EventArgs) Handles mnuNewScanner.Click
         Try
 
-            If ScannerNb < 1 Then
+            If ScannerNb < MaxScanner Then
                 ' At most one scanner is allowed, so the new one always goes to slot 1.
                 ScannerNb = ScannerNb + 1
                 ' Ceate a scanner Form
@@ -1584,14 +1578,14 @@ Public Class AppMain
                 End With
             Else
                 MsgBox("You cannot create a new Scanner Window !" & vbNewLine & _
-                       "Max Scanner = " & 1, MsgBoxStyle.Exclamation, "New Scanner")
+                       "Max Scanner = " & MaxScanner, MsgBoxStyle.Exclamation, "New Scanner")
             End If
         Catch ex As Exception
             Call newLogEvent(LogTypes.EROR, "mnuNewScanner_Click error: " & ex.Message, "")
         Finally
             ' This runs even after an error, so the menu is disabled whenever a scanner is
             ' counted, even if its form failed to open.
-            If ScannerNb >= 1 Then
+            If ScannerNb >= MaxScanner Then
                 Me.NewScannerToolStripMenuItem.Enabled = False
             End If
         End Try
@@ -1802,20 +1796,20 @@ Public Class AppMain
 
     Private Sub mnuNewViewer_Click(sender As System.Object, e As System.EventArgs) Handles mnuNewViewer.Click
         Try
-            If ViewerNb < 10 Then
+            If ViewerNb < MaxViewer Then
                 ViewerNb = ViewerNb + 1
                 ' The made-up file name normally does not exist, so the viewer starts with an
                 ' empty File.
                 Call readReaderSettings(ViewerNb, "My new file" & ViewerNb, True)
             Else
                 MsgBox("You cannot create a new Viewer Window !" & vbNewLine & _
-                   "Max Viewer = " & 10, MsgBoxStyle.Exclamation, "New Viewer")
+                   "Max Viewer = " & MaxViewer, MsgBoxStyle.Exclamation, "New Viewer")
             End If
         Catch ex As Exception
             Call newLogEvent(LogTypes.EROR, "mnuNewViewer_Click error: " & ex.Message, "")
         Finally
             ' The viewer menu is disabled once ten viewers are counted.
-            If ViewerNb >= 10 Then
+            If ViewerNb >= MaxViewer Then
                 Me.NewViewerToolStripMenuItem.Enabled = False
             End If
         End Try
@@ -1823,7 +1817,7 @@ Public Class AppMain
 
     Private Sub mnuNewSimulator_Click(sender As System.Object, e As System.EventArgs) Handles mnuNewSimulator.Click
         Try
-            If SimulatorNb < 1 Then
+            If SimulatorNb < MaxSimulator Then
                 SimulatorNb = SimulatorNb + 1
                 ' Create a simulator Form
                 Dim NewSimu As MBus_Scanner = New MBus_Scanner
@@ -1861,12 +1855,12 @@ Public Class AppMain
                 End With
             Else
                 MsgBox("You cannot create a new Simulator Window !" & vbNewLine & _
-                       "Max Simulator = " & 1, MsgBoxStyle.Exclamation, "New Simulator")
+                       "Max Simulator = " & MaxSimulator, MsgBoxStyle.Exclamation, "New Simulator")
             End If
         Catch ex As Exception
             Call newLogEvent(LogTypes.EROR, "mnuNewSimulator_Click error: " & ex.Message, "")
         Finally
-            If SimulatorNb >= 1 Then
+            If SimulatorNb >= MaxSimulator Then
                 Me.NewSimulatorToolStripMenuItem.Enabled = False
             End If
         End Try

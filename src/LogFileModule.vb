@@ -119,7 +119,7 @@ Module LogFileModule
                 ReadIniFile = sDefValue
                 ' A non-empty default is written back, so the key exists in the file next time.
                 If sDefValue.Length Then
-                    Dim ErrFlag As Integer = WritePrivateProfileString(SectionName, KeyName, sDefValue, strIniFile)
+                    WritePrivateProfileString(SectionName, KeyName, sDefValue, strIniFile)
                 End If
             End If
         Catch ex As Exception
